@@ -19,7 +19,7 @@ Partial Public Class main
         End If
         Dim coname As String = Dir(FolderBrowserDialog1.SelectedPath + "\*.xls", FileAttribute.System Or FileAttribute.Hidden Or FileAttribute.ReadOnly)
         ' Guarantees a trailing backslash; a drive root such as "D:\" already ends with one.
-        If Right$(FolderBrowserDialog1.SelectedPath, 1) <> "\" Then
+        If Strings.Right(FolderBrowserDialog1.SelectedPath, 1) <> "\" Then
             filepath = FolderBrowserDialog1.SelectedPath + "\"
         Else
             filepath = FolderBrowserDialog1.SelectedPath
@@ -261,7 +261,7 @@ tcs:
             Exit Sub
         End If
         ' Adds a trailing backslash so the file name can be appended directly.
-        If Right$(FolderBrowserDialog1.SelectedPath, 1) <> "\" Then
+        If Strings.Right(FolderBrowserDialog1.SelectedPath, 1) <> "\" Then
             dire = FolderBrowserDialog1.SelectedPath + "\"
         Else
             dire = FolderBrowserDialog1.SelectedPath
