@@ -372,6 +372,11 @@ Partial Public Class main
 lb1:
     End Sub
 
+    Private Sub main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+        bFormDragging = True
+        oPointClicked = e.Location
+    End Sub
+
     Private Sub main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         ' Releasing the mouse ends a form drag.
         bFormDragging = False
