@@ -33,6 +33,7 @@ Partial Public Class main
             str1 = sr1.ReadLine
             szcom.Items.Add(str1)
         Loop
+        sr1.Close()
 
         filename = Application.StartupPath & "\" & "curhbsz.ini"
         vname = GetINI("curhbfa", "hbfa", "", filename)

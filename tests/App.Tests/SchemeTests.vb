@@ -1,0 +1,80 @@
+' The scheme buttons of the settings panel, on the data files beside the program (restored after each test).
+Public Class SchemeTests
+    Implements IDisposable
+
+    Private ReadOnly dir As String = Application.StartupPath
+    Private ReadOnly kept As New Dictionary(Of String, String)
+
+    Public Sub New()
+        For Each name As String In {"szk.z", "curhbsz.ini", "默认设置.ini"}
+            kept(name) = File.ReadAllText(Path.Combine(dir, name))
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each pair In kept
+            File.WriteAllText(Path.Combine(dir, pair.Key), pair.Value)
+        Next
+        File.Delete(Path.Combine(dir, "月报.ini"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveThenChooseLoadsTheSchemeApplyAndDelete()
+        Using f As main = Window.Open(), d As New Dialogs()
+            f.fkhbradio.Checked = True
+            f.oshb.Checked = True
+            f.hbstartrow.Text = "3,2"
+            f.Combo1.SelectedIndex = 4
+            f.hbszradio.Checked = True
+            f.yespassradio.Checked = True
+            f.passwordtext.Text = "pw"
+            f.hbfilename.Text = "月报合并"
+            f.szcom.Text = "月报"
+            Window.Handle(f, "Button11_Click")
+            Assert.Equal("月报 方案保存成功！", d.Messages.Last())
+            Assert.Equal("默认设置" & vbCrLf & "月报", File.ReadAllText(Path.Combine(dir, "szk.z")))
+            Assert.Equal("2", GetINI("hbsz", "hbfsop", "", Path.Combine(dir, "月报.ini")))
+
+            f.szcom.Text = "默认设置"
+            Window.Handle(f, "szcom_SelectedIndexChanged")
+            Assert.True(f.hzhbradio.Checked)
+            f.szcom.Text = "月报"
+            Window.Handle(f, "szcom_SelectedIndexChanged")
+            Assert.True(f.fkhbradio.Checked)
+            Assert.True(f.oshb.Checked)
+            Assert.Equal("3,2", f.hbstartrow.Text)
+            Assert.Equal(4, f.Combo1.SelectedIndex)
+            Assert.True(f.hbszradio.Checked)
+            Assert.Equal("pw", f.passwordtext.Text)
+            Assert.Equal("月报合并", f.hbfilename.Text)
+
+            Window.Handle(f, "Button12_Click")
+            Assert.Equal("月报", GetINI("curhbfa", "hbfa", "", Path.Combine(dir, "curhbsz.ini")))
+        End Using
+        Using f As main = Window.Open(), d As New Dialogs("Yes")
+            Assert.True(f.fkhbradio.Checked)
+            Assert.Contains("月报", f.szcom.Items.Cast(Of String)())
+            Window.Handle(f, "Button3_Click_1")
+            Assert.Equal("确实要删除 月报 方案吗?", d.Messages(0))
+            Assert.False(File.Exists(Path.Combine(dir, "月报.ini")))
+            Assert.Equal("默认设置", File.ReadAllText(Path.Combine(dir, "szk.z")))
+            Assert.Equal("默认设置", GetINI("curhbfa", "hbfa", "", Path.Combine(dir, "curhbsz.ini")))
+            Assert.DoesNotContain("月报", f.szcom.Items.Cast(Of String)())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EmptyNameDefaultSchemeAndOverwriteAreChecked()
+        Using f As main = Window.Open(), d As New Dialogs("OK", "OK", "No")
+            f.szcom.Text = " "
+            Window.Handle(f, "Button11_Click")
+            f.szcom.Text = "默认设置"
+            Window.Handle(f, "Button3_Click_1")
+            Assert.True(File.Exists(Path.Combine(dir, "默认设置.ini")))
+            f.hbfilename.Text = "另一个名字"
+            Window.Handle(f, "Button11_Click")
+            Assert.Equal({"请输入方案名称!", "默认设置方案禁止删除!", "默认设置方案已经存在,是否覆盖?"}, d.Messages.ToArray())
+            Assert.Equal(kept("默认设置.ini"), File.ReadAllText(Path.Combine(dir, "默认设置.ini")))
+        End Using
+    End Sub
+End Class
