@@ -101,7 +101,7 @@ Partial Public Class main
         Dim refavalue As System.Guid
         Dim xlscns As Integer
         refavalue = New System.Guid("00024500-0000-0000-C000-000000000046")
-        xls = CType(System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(refavalue)), Excel.Application)
+        xls = New Excel.Application
         xlscns = CInt(Val(LTrim(RTrim(xls.Application.Version))))
         ' Version 12 and later allow 16384 columns per sheet; earlier versions allow 256.
         If xlscns >= 12 Then

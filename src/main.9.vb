@@ -126,7 +126,7 @@ Partial Public Class main
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
         Dim XLApp As Microsoft.Office.Interop.Excel.Application
 
-        XLApp = Activator.CreateInstance(Type.GetTypeFromCLSID(New Guid("00024500-0000-0000-C000-000000000046")))
+        XLApp = New Microsoft.Office.Interop.Excel.Application
         Dim m_Workbooks, mworkbooka As Workbook
         Dim m_worksheets, mysheet As Worksheet
 
