@@ -10,6 +10,7 @@ Imports NPOI.SS.Formula
 Imports NPOI.SS.Formula.PTG
 Imports NPOI.HSSF.UserModel
 Imports NPOI.XSSF.UserModel
+Imports NPOI.OpenXmlFormats.Spreadsheet
 
 Namespace Microsoft.Office.Interop.Excel
     ' One copied cell: its place in the block, its source position, stored value, formula and style.
@@ -203,26 +204,61 @@ Namespace Microsoft.Office.Interop.Excel
             Dim st As ICellStyle = Nothing
             If dst.StyleMap.TryGetValue(key, st) Then Return st
             st = b.CreateCellStyle()
-            If srcBook.GetType() Is b.GetType() Then
+            If TypeOf srcBook Is HSSFWorkbook AndAlso TypeOf b Is HSSFWorkbook Then
                 st.CloneStyleFrom(src)
             Else
                 st.Alignment = src.Alignment : st.VerticalAlignment = src.VerticalAlignment : st.WrapText = src.WrapText
-                st.BorderLeft = src.BorderLeft : st.BorderRight = src.BorderRight : st.BorderTop = src.BorderTop : st.BorderBottom = src.BorderBottom
-                st.LeftBorderColor = src.LeftBorderColor : st.RightBorderColor = src.RightBorderColor
-                st.TopBorderColor = src.TopBorderColor : st.BottomBorderColor = src.BottomBorderColor
-                st.FillPattern = src.FillPattern : st.FillForegroundColor = src.FillForegroundColor : st.FillBackgroundColor = src.FillBackgroundColor
                 st.DataFormat = b.CreateDataFormat().GetFormat(src.GetDataFormatString())
                 Dim f1 = src.GetFont(srcBook), f2 = b.CreateFont()
                 f2.FontName = f1.FontName : f2.FontHeightInPoints = f1.FontHeightInPoints : f2.IsBold = f1.IsBold : f2.IsItalic = f1.IsItalic
                 f2.Underline = f1.Underline : f2.Color = f1.Color : f2.IsStrikeout = f1.IsStrikeout
+                If TypeOf f1 Is XSSFFont AndAlso TypeOf f2 Is XSSFFont AndAlso CType(f1, XSSFFont).GetXSSFColor() IsNot Nothing Then CType(f2, XSSFFont).SetColor(CType(f1, XSSFFont).GetXSSFColor())
                 st.SetFont(f2)
+                If TypeOf b Is XSSFWorkbook Then
+                    XssfBorderFill(CType(st, XSSFCellStyle), CType(b, XSSFWorkbook), src, noBorders)
+                Else
+                    st.BorderLeft = src.BorderLeft : st.BorderRight = src.BorderRight : st.BorderTop = src.BorderTop : st.BorderBottom = src.BorderBottom
+                    st.LeftBorderColor = src.LeftBorderColor : st.RightBorderColor = src.RightBorderColor
+                    st.TopBorderColor = src.TopBorderColor : st.BottomBorderColor = src.BottomBorderColor
+                    st.FillPattern = src.FillPattern : st.FillForegroundColor = src.FillForegroundColor : st.FillBackgroundColor = src.FillBackgroundColor
+                End If
             End If
-            If noBorders Then
+            If noBorders AndAlso TypeOf b Is HSSFWorkbook Then
                 st.BorderLeft = BorderStyle.None : st.BorderRight = BorderStyle.None : st.BorderTop = BorderStyle.None : st.BorderBottom = BorderStyle.None
             End If
             dst.StyleMap(key) = st
             Return st
         End Function
+
+        ' NPOI 2.4.1's XSSF border and fill setters edit a record other styles may share, so an XSSF style
+        ' gets its border and fill as whole new records.
+        Private Sub XssfBorderFill(st As XSSFCellStyle, b As XSSFWorkbook, src As ICellStyle, noBorders As Boolean)
+            Dim bd As CT_Border, fl As CT_Fill
+            If TypeOf src Is XSSFCellStyle Then
+                bd = CType(Inner(src, "GetCTBorder"), CT_Border).Copy()
+                fl = CType(Inner(src, "GetCTFill"), CT_Fill).Copy()
+            Else
+                bd = New CT_Border()
+                Dim sides = {bd.AddNewLeft(), bd.AddNewRight(), bd.AddNewTop(), bd.AddNewBottom()}
+                Dim styles = {src.BorderLeft, src.BorderRight, src.BorderTop, src.BorderBottom}
+                Dim colors = {src.LeftBorderColor, src.RightBorderColor, src.TopBorderColor, src.BottomBorderColor}
+                For i = 0 To 3
+                    sides(i).style = CType(CInt(styles(i)), ST_BorderStyle)
+                    If styles(i) <> BorderStyle.None Then sides(i).color = New CT_Color() With {.indexed = CUInt(colors(i)), .indexedSpecified = True}
+                Next
+                fl = New CT_Fill()
+                Dim pf = fl.AddNewPatternFill()
+                pf.patternType = CType(CInt(src.FillPattern), ST_PatternType)
+                pf.fgColor = New CT_Color() With {.indexed = CUInt(src.FillForegroundColor), .indexedSpecified = True}
+                pf.bgColor = New CT_Color() With {.indexed = CUInt(src.FillBackgroundColor), .indexedSpecified = True}
+            End If
+            If noBorders Then bd = New CT_Border()
+            Dim xf = CType(Inner(st, "GetCoreXf"), CT_Xf)
+            xf.borderId = CUInt(b.GetStylesSource().PutBorder(New NPOI.XSSF.UserModel.Extensions.XSSFCellBorder(bd)))
+            xf.applyBorder = True
+            xf.fillId = CUInt(b.GetStylesSource().PutFill(New NPOI.XSSF.UserModel.Extensions.XSSFCellFill(fl)))
+            xf.applyFill = True
+        End Sub
 
         ' The style baseStyle with number format fmt, in workbook wb.
         Friend Function FmtStyle(wb As Workbook, baseStyle As ICellStyle, fmt As String) As ICellStyle

@@ -54,7 +54,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Friend ReadOnly Property Eval As IFormulaEvaluator
             Get
-                If ev Is Nothing Then ev = B.GetCreationHelper().CreateFormulaEvaluator()
+                If ev Is Nothing Then ev = If(TypeOf B Is HSSFWorkbook, CType(New HSSFFormulaEvaluator(B, New NoDependencies()), IFormulaEvaluator), New XSSFFormulaEvaluator(CType(B, XSSFWorkbook), New NoDependencies()))
                 Return ev
             End Get
         End Property
@@ -198,6 +198,15 @@ Namespace Microsoft.Office.Interop.Excel
             If books.Active Is Me Then books.Active = If(books.List.Count > 0, books.List(books.List.Count - 1), Nothing)
             If App.Clip IsNot Nothing AndAlso App.Clip.Src.Wb Is Me Then App.Clip = Nothing
         End Sub
+    End Class
+
+    ' Every change drops the evaluator, so it needs no dependency tracking (whose cache set indexes by
+    ' hash code and fails on Mono when the hash is negative).
+    Friend Class NoDependencies
+        Inherits NPOI.SS.Formula.IStabilityClassifier
+        Public Overrides Function IsCellFinal(sheetIndex As Integer, rowIndex As Integer, columnIndex As Integer) As Boolean
+            Return True
+        End Function
     End Class
 
     Public Class Sheets
