@@ -178,7 +178,6 @@ Namespace Microsoft.Office.Interop.Excel
                 b.CreateSheet(If(sn.Length > 31, sn.Substring(0, 31), sn))
                 Dim w As New Workbook(App, b, name, full, ".csv", ro)
                 ReadCsv(w.List(0), bytes)
-                w.Changed = False
                 Return Register(w)
             End If
             Dim pwd = If(Given(Password), CStr(Password), Nothing)

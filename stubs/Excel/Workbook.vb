@@ -22,7 +22,7 @@ Namespace Microsoft.Office.Interop.Excel
         Friend ReadOnly App As Application
         Private bk As IWorkbook
         Friend Name As String, FullName As String, OwnExt As String, RO As Boolean
-        Friend Closed As Boolean, Changed As Boolean
+        Friend Closed As Boolean
         Friend Raw As Byte()
         Friend ReadOnly List As New List(Of Worksheet)
         Friend ReadOnly StyleMap As New Dictionary(Of String, ICellStyle)
@@ -47,8 +47,8 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
+        ' Any change drops the formula evaluator, so values are worked out afresh.
         Friend Sub Touch()
-            Changed = True
             ev = Nothing
         End Sub
 
@@ -160,7 +160,7 @@ Namespace Microsoft.Office.Interop.Excel
                     File.WriteAllBytes(full, ms.ToArray())
                 End Using
             End If
-            FullName = full : Name = Path.GetFileName(full) : OwnExt = fmt : RO = False : Changed = False
+            FullName = full : Name = Path.GetFileName(full) : OwnExt = fmt : RO = False
         End Sub
 
         ' Moves every sheet into a workbook of the other file type (for saving .xls as .xlsx and back).
