@@ -36,6 +36,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return If(TypeOf b Is HSSFWorkbook, NPOI.SS.SpreadsheetVersion.EXCEL97, NPOI.SS.SpreadsheetVersion.EXCEL2007)
         End Function
 
+        ' The index of the plain cell style: 15 in .xls (0-14 are style records there), 0 in .xlsx.
+        Friend Function Plain(b As IWorkbook) As Short
+            Return If(TypeOf b Is HSSFWorkbook, 15S, 0S)
+        End Function
+
         ' The object an NPOI member that 2.4.1 keeps internal returns (the OOXML beans under XSSF objects).
         Friend Function Inner(o As Object, member As String) As Object
             Return o.GetType().GetMethod(member, System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.NonPublic).Invoke(o, Nothing)
@@ -346,7 +351,7 @@ Namespace Microsoft.Office.Interop.Excel
                     If styles AndAlso content Then
                         row.RemoveCell(c)
                     ElseIf styles Then
-                        c.CellStyle = ws.Wb.B.GetCellStyleAt(0)
+                        c.CellStyle = ws.Wb.B.GetCellStyleAt(Plain(ws.Wb.B))
                     Else
                         SetRaw(ws, c, Nothing)
                     End If

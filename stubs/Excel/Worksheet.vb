@@ -115,7 +115,7 @@ Namespace Microsoft.Office.Interop.Excel
                     Dim row = sh0.GetRow(r)
                     If row Is Nothing Then Continue For
                     For Each c In row.Cells
-                        If c.CellType = CellType.Blank AndAlso c.CellStyle.Index = 0 Then Continue For
+                        If c.CellType = CellType.Blank AndAlso c.CellStyle.Index = Plain(Wb.B) Then Continue For
                         r1 = Math.Min(r1, r + 1) : r2 = Math.Max(r2, r + 1)
                         c1 = Math.Min(c1, c.ColumnIndex + 1) : c2 = Math.Max(c2, c.ColumnIndex + 1)
                     Next
