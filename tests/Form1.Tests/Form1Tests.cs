@@ -1,0 +1,141 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using NPOI.SS.UserModel;
+using Xunit;
+using ExcelMerge;
+
+public class Form1Tests : IDisposable {
+	public void Dispose() { Ui.Clean(); }
+
+	static void CheckData(ISheet s, int top, string first) {
+		Assert.Equal(new object[] { "Name", "Amount", "Date", "Total" }, Enumerable.Range(0, 4).Select(c => s.Value(top, c)));
+		Assert.Equal(new object[] { first, 3.0, DateUtil.GetExcelDate(Data.Day), "=B2*2" }, Enumerable.Range(0, 4).Select(c => s.Value(top + 1, c)));
+		Assert.Equal("pear", s.Value(top + 2, 0));
+	}
+
+	static object[] ColumnA(ISheet s) { return Enumerable.Range(0, s.LastRowNum + 1).Select(r => s.Value(r, 0) as string == "" ? null : s.Value(r, 0)).ToArray(); }
+
+	[Fact]
+	public void FileMergeNPOI_PutsEverySheetOfTheFolderInOneWorkbook() {
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_Folder").Text = Data.In;
+			string said = f.Press("btn_FileMergeNPOI").Single();
+			Assert.Equal("成功合并到：" + Ui.Merged(), said);
+			IWorkbook w = Ui.Read(Ui.Merged());
+			Assert.Equal(new[] { "Data", "Notes", "Data(2)", "Sheet2" }, w.SheetNames());
+			CheckData(w.GetSheet("Data"), 0, "apple");
+			CheckData(w.GetSheet("Data(2)"), 0, "plum");
+			Assert.Equal(new object[] { "x", null, null, "y" }, ColumnA(w.GetSheet("Notes")));
+		}
+	}
+
+	[Fact]
+	public void SheetMergeNPOI_StacksTheSheetsOfOneWorkbook() {
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_ExcelFile").Text = Data.A;
+			Assert.StartsWith("成功合并到：", f.Press("btn_sheetMergeNPOI").Single());
+			ISheet s = Ui.Read(Ui.Merged()).GetSheet("汇总Sheet");
+			CheckData(s, 0, "apple");
+			Assert.Equal(new object[] { "Name", "apple", "pear", null, "x", null, null, "y" }, ColumnA(s));
+			Assert.Equal(3.0, s.Value(7, 1));
+		}
+	}
+
+	[Fact]
+	public void SheetSplitNPOI_WritesOneFilePerSheetIntoAnEmptiedSplitFolder() {
+		using (Form1 f = Ui.Open()) {
+			Directory.CreateDirectory(Ui.SplitDir);
+			File.WriteAllText(Path.Combine(Ui.SplitDir, "old.xlsx"), "from an earlier run");
+			f.Get<TextBox>("tb_ExcelFileSplit").Text = Data.A;
+			Assert.Equal(new[] { "成功拆分到" + Ui.SplitDir }, f.Press("btn_sheetSplitNPOI"));
+			Assert.Equal(new[] { "Data.xlsx", "Empty.xlsx", "Notes.xlsx" }, Directory.GetFiles(Ui.SplitDir).Select(Path.GetFileName).OrderBy(n => n));
+			IWorkbook w = Ui.Read(Path.Combine(Ui.SplitDir, "Data.xlsx"));
+			Assert.Equal(new[] { "Data" }, w.SheetNames());
+			CheckData(w.GetSheetAt(0), 0, "apple");
+			Assert.Equal(new[] { "Notes" }, Ui.Read(Path.Combine(Ui.SplitDir, "Notes.xlsx")).SheetNames());
+		}
+	}
+
+	[Fact]
+	public void Pickers_FillTheFolderAndFileBoxes() {
+		using (Form1 f = Ui.Open()) {
+			f.Press("btn_FolderSelect");   // OK on the folder the dialog shows selected: home
+			Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal), f.Get<TextBox>("tb_Folder").Text);
+			f.Press("btn_ExcelSelect", Data.A);
+			Assert.Equal(Data.A, f.Get<TextBox>("tb_ExcelFile").Text);
+			f.Press("btn_ExcelSelectSplit", Data.B);
+			Assert.Equal(Data.B, f.Get<TextBox>("tb_ExcelFileSplit").Text);
+		}
+	}
+
+	// Rules the jobs rest on.
+
+	[Fact]
+	public void OutputIsXlsWhenNoInputIsXlsx() {
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_Folder").Text = Data.XlsOnly;
+			f.Press("btn_FileMergeNPOI");
+			Assert.EndsWith(".xls", Ui.Merged());
+			Assert.Equal(new[] { "Data", "Sheet2" }, Ui.Read(Ui.Merged()).SheetNames());
+			Ui.Clean();
+			f.Get<TextBox>("tb_ExcelFile").Text = Data.B;
+			f.Press("btn_sheetMergeNPOI");
+			CheckData(Ui.Read(Ui.Merged()).GetSheet("汇总Sheet"), 0, "plum");
+			f.Get<TextBox>("tb_ExcelFileSplit").Text = Data.B;
+			f.Press("btn_sheetSplitNPOI");
+			Assert.Equal(new[] { "Data.xls", "Sheet2.xls" }, Directory.GetFiles(Ui.SplitDir).Select(Path.GetFileName).OrderBy(n => n));
+		}
+	}
+
+	[Fact]
+	public void BlankRowsAndEmptySheets_AreLeftOutOnlyWhenTicked() {
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_ExcelFile").Text = Data.A;
+			f.Get<CheckBox>("cb_sheetMergeNPOI").Checked = true;
+			f.Press("btn_sheetMergeNPOI");
+			Assert.Equal(new object[] { "Name", "apple", "pear", "x", "y" }, ColumnA(Ui.Read(Ui.Merged()).GetSheet("汇总Sheet")));
+			Ui.Clean();
+			f.Get<TextBox>("tb_Folder").Text = Data.In;
+			f.Get<CheckBox>("cb_FileMergeNPOI").Checked = false;
+			f.Press("btn_FileMergeNPOI");
+			Assert.Equal(new[] { "Data", "Empty", "Notes", "Data(2)", "Sheet2" }, Ui.Read(Ui.Merged()).SheetNames());
+		}
+	}
+
+	[Fact]
+	public void ErrorList_NamesTheBrokenFiles_AndGoesAfterACleanRun() {
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_Folder").Text = Data.In;
+			f.Press("btn_FileMergeNPOI");
+			Assert.Equal(Path.Combine(Data.In, "broken.xlsx") + "\r\n", File.ReadAllText(Ui.ErrorList));
+			f.Get<TextBox>("tb_Folder").Text = Data.XlsOnly;
+			f.Press("btn_FileMergeNPOI");
+			Assert.False(File.Exists(Ui.ErrorList));
+		}
+	}
+
+	[Fact]
+	public void SheetMergeNPOI_RefusesColumns() {
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_ExcelFile").Text = Data.A;
+			f.Get<RadioButton>("rbtn_ColumnsMerge").Checked = true;
+			Assert.Equal(new[] { "兼容模式暂不支持横向合并，请重新选择！" }, f.Press("btn_sheetMergeNPOI"));
+			Assert.Empty(Directory.GetFiles(Ui.Out, "汇总(*)*"));
+		}
+	}
+
+	[Fact]
+	public void Program_StaysOpenOnlyWithHangsoftware() {
+		string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Form1.exe");
+		string mono = Process.GetCurrentProcess().MainModule.FileName;
+		using (Process bare = Process.Start(mono, "\"" + exe + "\""), hang = Process.Start(mono, "\"" + exe + "\" -hangsoftware")) {
+			Assert.True(bare.WaitForExit(30000));
+			Assert.Equal(0, bare.ExitCode);
+			Assert.False(hang.WaitForExit(5000));
+			hang.Kill();
+		}
+	}
+}
