@@ -18,17 +18,39 @@ public class Form1Tests : IDisposable {
 
 	static object[] ColumnA(ISheet s) { return Enumerable.Range(0, s.LastRowNum + 1).Select(r => s.Value(r, 0) as string == "" ? null : s.Value(r, 0)).ToArray(); }
 
-	[Fact]
-	public void FileMergeNPOI_PutsEverySheetOfTheFolderInOneWorkbook() {
+	// Excel names a copied sheet "Data (2)", NPOI's path "Data(2)"; only the NPOI path leaves out empty sheets.
+	[Theory]
+	[InlineData("btn_FileMerge", "Data,Empty,Notes,Data (2),Sheet2")]
+	[InlineData("btn_FileMergeNPOI", "Data,Notes,Data(2),Sheet2")]
+	public void FileMerge_PutsEverySheetOfTheFolderInOneWorkbook(string button, string sheets) {
 		using (Form1 f = Ui.Open()) {
 			f.Get<TextBox>("tb_Folder").Text = Data.In;
-			string said = f.Press("btn_FileMergeNPOI").Single();
+			string said = f.Press(button).Single();
 			Assert.Equal("成功合并到：" + Ui.Merged(), said);
 			IWorkbook w = Ui.Read(Ui.Merged());
-			Assert.Equal(new[] { "Data", "Notes", "Data(2)", "Sheet2" }, w.SheetNames());
+			Assert.Equal(sheets.Split(','), w.SheetNames());
 			CheckData(w.GetSheet("Data"), 0, "apple");
-			CheckData(w.GetSheet("Data(2)"), 0, "plum");
+			CheckData(w.GetSheet(sheets.Split(',')[sheets.Split(',').Length - 2]), 0, "plum");
 			Assert.Equal(new object[] { "x", null, null, "y" }, ColumnA(w.GetSheet("Notes")));
+		}
+	}
+
+	[Fact]
+	public void SheetMerge_PutsTheSheetsBelowOrBesideEachOtherThroughExcel() {
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_ExcelFile").Text = Data.A;
+			Assert.StartsWith("成功合并到：", f.Press("btn_sheetMerge").Single());
+			IWorkbook w = Ui.Read(Ui.Merged());
+			Assert.StartsWith("汇总Sheet(", w.SheetNames().Single());
+			CheckData(w.GetSheetAt(0), 0, "apple");
+			Assert.Equal(new object[] { "Name", "apple", "pear", "x", null, null, "y" }, ColumnA(w.GetSheetAt(0)));
+			Ui.Clean();
+			f.Get<RadioButton>("rbtn_ColumnsMerge").Checked = true;
+			f.Press("btn_sheetMerge");
+			ISheet s = Ui.Read(Ui.Merged()).GetSheetAt(0);
+			CheckData(s, 0, "apple");
+			Assert.Equal(new object[] { "x", null, null, "y" }, Enumerable.Range(0, 4).Select(r => s.Value(r, 4)));
+			Assert.Equal(3.0, s.Value(3, 5));
 		}
 	}
 
@@ -44,13 +66,15 @@ public class Form1Tests : IDisposable {
 		}
 	}
 
-	[Fact]
-	public void SheetSplitNPOI_WritesOneFilePerSheetIntoAnEmptiedSplitFolder() {
+	[Theory]
+	[InlineData("btn_sheetSplit")]
+	[InlineData("btn_sheetSplitNPOI")]
+	public void SheetSplit_WritesOneFilePerSheetIntoAnEmptiedSplitFolder(string button) {
 		using (Form1 f = Ui.Open()) {
 			Directory.CreateDirectory(Ui.SplitDir);
 			File.WriteAllText(Path.Combine(Ui.SplitDir, "old.xlsx"), "from an earlier run");
 			f.Get<TextBox>("tb_ExcelFileSplit").Text = Data.A;
-			Assert.Equal(new[] { "成功拆分到" + Ui.SplitDir }, f.Press("btn_sheetSplitNPOI"));
+			Assert.Equal(new[] { "成功拆分到" + Ui.SplitDir }, f.Press(button));
 			Assert.Equal(new[] { "Data.xlsx", "Empty.xlsx", "Notes.xlsx" }, Directory.GetFiles(Ui.SplitDir).Select(Path.GetFileName).OrderBy(n => n));
 			IWorkbook w = Ui.Read(Path.Combine(Ui.SplitDir, "Data.xlsx"));
 			Assert.Equal(new[] { "Data" }, w.SheetNames());
@@ -62,30 +86,33 @@ public class Form1Tests : IDisposable {
 	[Fact]
 	public void Pickers_FillTheFolderAndFileBoxes() {
 		using (Form1 f = Ui.Open()) {
-			f.Press("btn_FolderSelect");   // OK on the folder the dialog shows selected: home
-			Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal), f.Get<TextBox>("tb_Folder").Text);
-			f.Press("btn_ExcelSelect", Data.A);
+			string folder = f.Press("btn_FolderSelect").Single();   // OK on the folder the dialog shows
+			Assert.NotEmpty(folder);
+			Assert.Equal(folder, f.Get<TextBox>("tb_Folder").Text);
+			Assert.Equal(new[] { Data.A }, f.Press("btn_ExcelSelect", Data.A));
 			Assert.Equal(Data.A, f.Get<TextBox>("tb_ExcelFile").Text);
-			f.Press("btn_ExcelSelectSplit", Data.B);
+			Assert.Equal(new[] { Data.B }, f.Press("btn_ExcelSelectSplit", Data.B));
 			Assert.Equal(Data.B, f.Get<TextBox>("tb_ExcelFileSplit").Text);
 		}
 	}
 
 	// Rules the jobs rest on.
 
-	[Fact]
-	public void OutputIsXlsWhenNoInputIsXlsx() {
+	[Theory]
+	[InlineData("btn_FileMerge", "btn_sheetMerge", "btn_sheetSplit")]
+	[InlineData("btn_FileMergeNPOI", "btn_sheetMergeNPOI", "btn_sheetSplitNPOI")]
+	public void OutputIsXlsWhenNoInputIsXlsx(string folderMerge, string sheetMerge, string split) {
 		using (Form1 f = Ui.Open()) {
 			f.Get<TextBox>("tb_Folder").Text = Data.XlsOnly;
-			f.Press("btn_FileMergeNPOI");
+			f.Press(folderMerge);
 			Assert.EndsWith(".xls", Ui.Merged());
 			Assert.Equal(new[] { "Data", "Sheet2" }, Ui.Read(Ui.Merged()).SheetNames());
 			Ui.Clean();
 			f.Get<TextBox>("tb_ExcelFile").Text = Data.B;
-			f.Press("btn_sheetMergeNPOI");
-			CheckData(Ui.Read(Ui.Merged()).GetSheet("汇总Sheet"), 0, "plum");
+			f.Press(sheetMerge);
+			CheckData(Ui.Read(Ui.Merged()).GetSheetAt(0), 0, "plum");
 			f.Get<TextBox>("tb_ExcelFileSplit").Text = Data.B;
-			f.Press("btn_sheetSplitNPOI");
+			f.Press(split);
 			Assert.Equal(new[] { "Data.xls", "Sheet2.xls" }, Directory.GetFiles(Ui.SplitDir).Select(Path.GetFileName).OrderBy(n => n));
 		}
 	}
@@ -105,14 +132,16 @@ public class Form1Tests : IDisposable {
 		}
 	}
 
-	[Fact]
-	public void ErrorList_NamesTheBrokenFiles_AndGoesAfterACleanRun() {
+	[Theory]
+	[InlineData("btn_FileMerge")]
+	[InlineData("btn_FileMergeNPOI")]
+	public void ErrorList_NamesTheBrokenFiles_AndGoesAfterACleanRun(string button) {
 		using (Form1 f = Ui.Open()) {
 			f.Get<TextBox>("tb_Folder").Text = Data.In;
-			f.Press("btn_FileMergeNPOI");
+			f.Press(button);
 			Assert.Equal(Path.Combine(Data.In, "broken.xlsx") + "\r\n", File.ReadAllText(Ui.ErrorList));
 			f.Get<TextBox>("tb_Folder").Text = Data.XlsOnly;
-			f.Press("btn_FileMergeNPOI");
+			f.Press(button);
 			Assert.False(File.Exists(Ui.ErrorList));
 		}
 	}

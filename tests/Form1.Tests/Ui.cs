@@ -29,20 +29,24 @@ static class Ui {
 	public static T Get<T>(this Form1 f, string name) where T : Control { return (T)f.Controls.Find(name, true)[0]; }
 
 	// Presses the button; each message box is read and closed with OK, each file dialog gets
-	// `pick` typed into its file name box (kept as proposed if null) and is confirmed.
+	// `pick` typed into its file name box (kept as proposed if null) and is confirmed. Returns the
+	// messages and the dialogs' picks.
 	public static List<string> Press(this Form1 f, string button, string pick = null) {
 		List<string> said = new List<string>();
+		int seen = 0;
 		Timer t = new Timer { Interval = 100 };
 		t.Tick += delegate {
 			foreach (Form d in Application.OpenForms.Cast<Form>().Where(x => x != f).ToList()) {
 				if (d.GetType().Name == "MessageBoxForm") {
 					said.Add((string)d.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(d));
 					d.DialogResult = DialogResult.OK;
-				} else {
+				} else if (++seen > 10) {   // a dialog is answered once it has settled
 					List<Control> all = Flat(d).ToList();
 					ComboBox name = all.OfType<ComboBox>().FirstOrDefault(c => c.DropDownStyle == ComboBoxStyle.DropDown);
 					if (name != null && pick != null) name.Text = pick;
 					all.OfType<Button>().First(b => b.Text == "Open" || b.Text == "OK").PerformClick();
+					object dialog = d.GetType().GetField("owner", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(d);
+					said.Add(dialog is FolderBrowserDialog ? ((FolderBrowserDialog)dialog).SelectedPath : ((FileDialog)dialog).FileName);
 				}
 			}
 		};
