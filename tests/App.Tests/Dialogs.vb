@@ -10,7 +10,8 @@ Public Class Dialogs
     Private settling As Integer
 
     ' Each box or dialog takes the next reply: a message box's button ("OK", "Yes", "No", "Cancel"; "OK" once they run out),
-    ' a file dialog's file name(s) ("a.xls" or "a.xls|b.xls"), a folder dialog's folder; "Cancel" cancels a dialog.
+    ' a file dialog's file name(s) ("a.xls" or "a.xls|b.xls"), a folder dialog's folder; "Cancel" cancels a dialog;
+    ' a window of the program the names of its buttons to click ("cpubd,OK_Button").
     Public Sub New(ParamArray buttons() As String)
         replies = New Queue(Of String)(buttons)
         AddHandler timer.Tick, AddressOf Answer
@@ -45,6 +46,20 @@ Public Class Dialogs
                     CType(owner, FolderBrowserDialog).SelectedPath = reply
                     f.DialogResult = DialogResult.OK
                 End If
+                Exit For
+            ElseIf f.Modal AndAlso f.Visible AndAlso f.Tag Is Nothing AndAlso f.GetType().Namespace = "ExcelMerge" Then
+                ' A window of the program: the reply names the buttons to click, in order (after this tick, so that
+                ' the boxes they open are answered too).
+                f.Tag = "answering"
+                Messages.Add(f.Text)
+                Dim names() As String = replies.Dequeue().Split(","c)
+                f.BeginInvoke(New Action(Sub()
+                                             For Each name As String In names
+                                                 Dim button As Object = f.Controls.Find(name, True)(0)
+                                                 button.PerformClick()
+                                             Next
+                                             f.Tag = Nothing
+                                         End Sub))
                 Exit For
             End If
         Next
