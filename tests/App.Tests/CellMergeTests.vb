@@ -15,7 +15,7 @@ Public Class CellMergeTests
 
     ' Lists the files, sets the mode's radio button and range (columns from Combo3 to Combo4), runs the Sub that 开始合并 starts
     ' for that mode, answering its boxes with OK; returns the saved result's rows and the boxes' texts.
-    Private Shared Function Run(mode As Func(Of main, RadioButton), routine As Action(Of main), col1 As Integer, col2 As Integer, Optional rows As String = "2") As (Rows As List(Of Object()), Messages As List(Of String))
+    Private Shared Function Run(mode As Func(Of main, RadioButton), routine As Action(Of main), col1 As Integer, col2 As Integer) As (Rows As List(Of Object()), Messages As List(Of String))
         Dim out = Books.NewFolder()
         Using f As main = Window.Open(), d As New Dialogs()
             f.filelistbox.Items.AddRange(Inputs())
@@ -25,12 +25,11 @@ Public Class CellMergeTests
             f.dygszsjstartrow.Text = "2"
             f.dygszsjendrow.Text = "3"
             f.Combo1.SelectedIndex = 0
-            f.hbstartrow.Text = rows
+            f.hbstartrow.Text = "2"
             f.hbsavedir.Text = out
             f.hbfilename.Text = "结果"
             routine(f)
-            Dim file = Path.Combine(out, "结果.xlsx")
-            Return (If(IO.File.Exists(file), Books.Rows(file), Nothing), d.Messages)
+            Return (Books.Rows(Path.Combine(out, "结果.xlsx")), d.Messages)
         End Using
     End Function
 
