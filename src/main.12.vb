@@ -338,7 +338,7 @@ its1:
         If OpenFileDialog1.ShowDialog() <> Windows.Forms.DialogResult.Cancel Then
             ' The folder of the first selected file is stored in sz.ini and used as the starting
             ' folder next time.
-            Dim fgfilefirstpath As String = Mid(OpenFileDialog1.FileNames(0), 1, InStrRev(OpenFileDialog1.FileNames(0), "\") - 1)
+            Dim fgfilefirstpath As String = Mid(OpenFileDialog1.FileNames(0), 1, InStrRev(OpenFileDialog1.FileNames(0), IO.Path.DirectorySeparatorChar) - 1)
             WriteINI("hbsz", "hbfilepath", fgfilefirstpath, Application.StartupPath & "\sz.ini")
             filelistbox.Items.AddRange(OpenFileDialog1.FileNames)
             filelist2.Items.AddRange(OpenFileDialog1.FileNames)
