@@ -22,9 +22,17 @@ Public Class RegistrationTests
         Dim cpu As String = PhysicalDrive.getcpuid()
         Assert.Matches("^[0-9A-F]{16}$", cpu)
         Assert.Equal(jmzcm(cpu) & vbCrLf, File.ReadAllText(request))
-        Using f As main = Window.Open()
+        ' Bound to the CPU, a merge reads the CPU id again and still runs as the trial: 5 rows of the file, from row 1.
+        Dim dir As String = Books.NewFolder()
+        Books.Make(Path.Combine(dir, "a.xlsx"), ("S", Enumerable.Range(0, 9).Select(Function(i) New Object() {"r" & i}).ToArray()))
+        Using f As main = Window.Open(), d As New Dialogs()
+            Assert.Equal("(未注册)", f.zcts.Text)
+            f.filelistbox.Items.Add(Path.Combine(dir, "a.xlsx"))
+            f.hbsavedir.Text = dir
+            f.allsthztoone()
             Assert.Equal("(未注册)", f.zcts.Text)
         End Using
+        Assert.Equal(5, Books.Rows(Path.Combine(dir, "合并后的excel文件.xlsx")).Count)
     End Sub
 
     <Fact>
