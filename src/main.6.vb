@@ -178,7 +178,7 @@ Partial Public Class main
         shcopycol = 5
         ufdtjl = 0
         If zcjcbool = False Then
-            MsgBox("软件未注册只能合并每个Excel文件的前" & Str(shcopycol) & "行，要想完整合并数据请注册正式版。", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "Excel合并精灵")
+            MsgBox("软件未注册只能合并每个Excel文件的前" & Conversion.Str(shcopycol) & "行，要想完整合并数据请注册正式版。", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "Excel合并精灵")
         End If
         On Error Resume Next
         hbmaxrow = Sheet2.Rows.Count

@@ -138,7 +138,7 @@ Namespace Microsoft.Office.Interop.Excel
                     Case Else : Throw New COMException("SaveAs method of Workbook class failed", &H800A03EC)
                 End Select
             End If
-            If ext = "" Then fn &= fmt
+            If Not known Then fn &= fmt
             Dim full = Path.GetFullPath(fn)
             If RO AndAlso String.Equals(full, FullName, StringComparison.OrdinalIgnoreCase) Then
                 Throw New COMException("Cannot access read-only document '" & Name & "'.", &H800A03EC)
