@@ -371,7 +371,7 @@ Partial Public Class main
 lsaskssj:
                 hbxh = hbxh - 1
             Loop
-            str = Mid(filelistbox.Items(j), InStrRev(filelistbox.Items(j), "\") + 1, Len(filelistbox.Items(j)) - InStrRev(filelistbox.Items(j), "\"))
+            str = Mid(filelistbox.Items(j), InStrRev(filelistbox.Items(j), IO.Path.DirectorySeparatorChar) + 1, Len(filelistbox.Items(j)) - InStrRev(filelistbox.Items(j), IO.Path.DirectorySeparatorChar))
             ' Drops the extension, so the output is named from the source file's base name.
             str = Mid(str, 1, InStrRev(str, ".") - 1)
             wjpath = newmypath & "合并" & str

@@ -5,7 +5,7 @@ Public Class MergeModes34Tests
     Private Shared ReadOnly head As Object() = {"编号", "名称", "数量", "备注"}
 
     ' a.xlsx (一月: 7 rows, 表头: header only, 三月: 2 rows), b.xls, c.csv, bad.xlsx (not a workbook); column D lies past the
-    ' last merged column C. Listed as the Windows program lists them (folder\name).
+    ' last merged column C. Listed as the file dialog lists them.
     Private Function Form(ParamArray names() As String) As main
         Books.Make(Path.Combine(dir, "a.xlsx"),
             ("一月", {head}.Concat(Enumerable.Range(1, 7).Select(Function(i) New Object() {i, "a" & i, i * 10, "x"})).ToArray()),
@@ -15,7 +15,7 @@ Public Class MergeModes34Tests
         Books.Make(Path.Combine(dir, "c.csv"), ("c", {head, New Object() {1, "c1", 5, "x"}, New Object() {2, "c2", 6, "x"}}))
         File.WriteAllText(Path.Combine(dir, "bad.xlsx"), "not a workbook")
         Dim f As main = Window.Open()
-        f.filelistbox.Items.AddRange(names.Select(Function(n) dir & "\" & n).ToArray())
+        f.filelistbox.Items.AddRange(names.Select(Function(n) Path.Combine(dir, n)).ToArray())
         f.hbsavedir.Text = outDir
         f.Combo1.SelectedIndex = 2
         Return f
@@ -48,7 +48,7 @@ Public Class MergeModes34Tests
         Assert.Equal(C, Out("合并c.xlsx"))
         ' The file that won't open leaves its new workbook empty, saved under its name all the same.
         Assert.All(Out("合并bad.xlsx"), Sub(row) Assert.Empty(row))
-        Assert.Equal({R("文件名", "合并结果"), R("a.xlsx", "成功"), R("b.xls", "成功"), R("c.csv", "成功"), R("bad.xlsx", "失败")}, Out("合并结果报告.xlsx"))
+        Assert.Equal({R("文件名", "合并结果"), R(Path.Combine(dir, "a.xlsx"), "成功"), R(Path.Combine(dir, "b.xls"), "成功"), R(Path.Combine(dir, "c.csv"), "成功"), R(Path.Combine(dir, "bad.xlsx"), "失败")}, Out("合并结果报告.xlsx"))
     End Sub
 
     ' The output name is 合并 + the name up to its last dot; odd sheets only; the last row left out; rows whose key (column A)
@@ -60,7 +60,7 @@ Public Class MergeModes34Tests
             ("S2", {head, R(5, "even", 0)}),
             ("S3", {head, R(7, "y7", 70), R(8, "y8", 80), R(9, "end", 0)}))
         Using f As main = Form(), d As New Dialogs()
-            f.filelistbox.Items.Add(dir & "\q1.report.xls")
+            f.filelistbox.Items.Add(Path.Combine(dir, "q1.report.xls"))
             f.dwjhbradio.Checked = True
             f.jshb.Checked = True
             f.hbstartrow.Text = "1,2,2"
@@ -85,7 +85,7 @@ Public Class MergeModes34Tests
         Assert.Equal({H3, R(8.0, "c8", 80.0), R(9.0, "c9", 90.0)}, Out("合并后的excel文件.xlsx", "2"))
         Assert.Equal(B, Out("合并后的excel文件.xlsx", "3"))
         Assert.Equal(C, Out("合并后的excel文件.xlsx", "4"))
-        Assert.Equal({R("文件名", "合并结果"), R("bad.xlsx", "失败"), R("a.xlsx", "成功"), R("b.xls", "成功"), R("c.csv", "成功")}, Out("合并结果报告.xlsx"))
+        Assert.Equal({R("文件名", "合并结果"), R(Path.Combine(dir, "bad.xlsx"), "失败"), R(Path.Combine(dir, "a.xlsx"), "成功"), R(Path.Combine(dir, "b.xls"), "成功"), R(Path.Combine(dir, "c.csv"), "成功")}, Out("合并结果报告.xlsx"))
     End Sub
 
     ' Chosen sheets by number; the start row raises the trial cap (rows 1 to 8) and drops a sheet that ends above it.
@@ -101,7 +101,7 @@ Public Class MergeModes34Tests
         Assert.Equal({"1", "2"}, Books.SheetNames(Path.Combine(outDir, "合并后的excel文件.xlsx")))
         Assert.Equal(A1to4.Concat({R(5.0, "a5", 50.0), R(6.0, "a6", 60.0), R(7.0, "a7", 70.0)}), Out("合并后的excel文件.xlsx", "1"))
         Assert.Equal(B, Out("合并后的excel文件.xlsx", "2"))
-        Assert.Equal({R("文件名", "合并结果"), R("a.xlsx", "成功"), R("b.xls", "成功")}, Out("合并结果报告.xlsx"))
+        Assert.Equal({R("文件名", "合并结果"), R(Path.Combine(dir, "a.xlsx"), "成功"), R(Path.Combine(dir, "b.xls"), "成功")}, Out("合并结果报告.xlsx"))
     End Sub
 
     ' Once a result sheet has been added, a file that won't open ends the run with a message and nothing saved.
