@@ -274,11 +274,11 @@ Partial Public Class main
                             xWSh.Visible = Excel.XlSheetVisibility.xlSheetVisible
                             ' Any sheet carrying this name is deleted later, including one that
                             ' already had it before this run.
-                            xWSh.Name = "delsheettsbdsheet"
+                            xWSh.Name = "delsheettsbdsheet" & i
                         End If
                     Else
                         xWSh.Visible = Excel.XlSheetVisibility.xlSheetVisible
-                        xWSh.Name = "delsheettsbdsheet"
+                        xWSh.Name = "delsheettsbdsheet" & i
                     End If
                 End If
             Next
@@ -312,7 +312,7 @@ Partial Public Class main
 
             '关于隐藏工作表
             For Each sheet2 In xWBk.Sheets
-                If sheet2.name = "delsheettsbdsheet" Then
+                If sheet2.name Like "delsheettsbdsheet*" Then
                     xApp.DisplayAlerts = False
                     sheet2.Delete()
                 End If

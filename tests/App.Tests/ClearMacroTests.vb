@@ -97,8 +97,8 @@ Public Class ClearMacroTests
                 Assert.Equal("宏清除完毕！", f.jdlabel2.Text)
             End Using
             For Each file As String In {xlsm, xls}
-                ' 隐藏 is deleted. 深藏 is shown but stays: by then its sheet's marker name is taken, so renaming it fails.
-                Assert.Equal({"表一", "深藏"}, Books.SheetNames(file))
+                ' Both hidden sheets are deleted.
+                Assert.Equal({"表一"}, Books.SheetNames(file))
                 Assert.Equal((0, 0, False), Kept(file))
                 Assert.Equal(Data, Books.Rows(file, "表一"))
             Next

@@ -35,11 +35,10 @@ Public Class SchemeTests
             Assert.Equal("默认设置" & vbCrLf & "月报", File.ReadAllText(Path.Combine(dir, "szk.z")))
             Assert.Equal("2", GetINI("hbsz", "hbfsop", "", Path.Combine(dir, "月报.ini")))
 
-            f.szcom.Text = "默认设置"
-            Window.Handle(f, "szcom_SelectedIndexChanged")
+            f.szcom.SelectedIndex = -1
+            f.szcom.SelectedItem = "默认设置"
             Assert.True(f.hzhbradio.Checked)
-            f.szcom.Text = "月报"
-            Window.Handle(f, "szcom_SelectedIndexChanged")
+            f.szcom.SelectedItem = "月报"
             Assert.True(f.fkhbradio.Checked)
             Assert.True(f.oshb.Checked)
             Assert.Equal("3,2", f.hbstartrow.Text)
@@ -64,8 +63,12 @@ Public Class SchemeTests
     End Sub
 
     <Fact>
-    Public Sub EmptyNameDefaultSchemeAndOverwriteAreChecked()
-        Using f As main = Window.Open(), d As New Dialogs("OK", "OK", "No")
+    Public Sub EmptyNameDefaultSchemeOverwriteAndAMissingFileAreChecked()
+        File.WriteAllText(Path.Combine(dir, "szk.z"), "默认设置" & vbCrLf & "旧方案")
+        Using f As main = Window.Open(), d As New Dialogs("OK", "OK", "OK", "No", "OK", "Yes")
+            Window.Handle(f, "szbt_Click")
+            Window.Handle(f, "Button2_Click_1")
+            Assert.Equal("", f.szcom.Text)
             f.szcom.Text = " "
             Window.Handle(f, "Button11_Click")
             f.szcom.Text = "默认设置"
@@ -73,8 +76,13 @@ Public Class SchemeTests
             Assert.True(File.Exists(Path.Combine(dir, "默认设置.ini")))
             f.hbfilename.Text = "另一个名字"
             Window.Handle(f, "Button11_Click")
-            Assert.Equal({"请输入方案名称!", "默认设置方案禁止删除!", "默认设置方案已经存在,是否覆盖?"}, d.Messages.ToArray())
             Assert.Equal(kept("默认设置.ini"), File.ReadAllText(Path.Combine(dir, "默认设置.ini")))
+            ' A listed scheme whose file is gone is offered for deletion.
+            f.szcom.SelectedItem = "旧方案"
+            Assert.Equal({"请修改各项设置后，输入方案名称并保存方案，如果要使用新方案请点击应用方案。", "请输入方案名称!", "默认设置方案禁止删除!", "默认设置方案已经存在,是否覆盖?",
+                          "旧方案方案文件不存", "确实要删除 旧方案 方案吗?"}, d.Messages.Take(6).ToArray())
+            Assert.Equal("默认设置", File.ReadAllText(Path.Combine(dir, "szk.z")))
+            Assert.DoesNotContain("旧方案", f.szcom.Items.Cast(Of String)())
         End Using
     End Sub
 End Class
