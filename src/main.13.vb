@@ -302,7 +302,7 @@ tcs:
         If OpenFileDialog1.ShowDialog() <> Windows.Forms.DialogResult.Cancel Then
             ' This is the folder of the first file without its trailing backslash. For
             ' "C:\data\a.xls", InStrRev gives 8, so Mid takes characters 1 to 7: "C:\data".
-            spath = Mid(OpenFileDialog1.FileNames(0), 1, InStrRev(OpenFileDialog1.FileNames(0), "\") - 1)
+            spath = Mid(OpenFileDialog1.FileNames(0), 1, InStrRev(OpenFileDialog1.FileNames(0), IO.Path.DirectorySeparatorChar) - 1)
             WriteINI("hbsz", "selfilepath", spath, Application.StartupPath + "\sz.ini")
             filelistbox.Items.AddRange(OpenFileDialog1.FileNames)
             filelist2.Items.AddRange(OpenFileDialog1.FileNames)
@@ -683,7 +683,7 @@ tcs:
         OpenFileDialog1.FileName = ""
         OpenFileDialog1.Filter = "Excel文件(*.xls*)|*.xls*|Excel文件(*.csv)|*.csv"
         If OpenFileDialog1.ShowDialog() <> Windows.Forms.DialogResult.Cancel Then
-            spath = Mid(OpenFileDialog1.FileNames(0), 1, InStrRev(OpenFileDialog1.FileNames(0), "\") - 1)
+            spath = Mid(OpenFileDialog1.FileNames(0), 1, InStrRev(OpenFileDialog1.FileNames(0), IO.Path.DirectorySeparatorChar) - 1)
             WriteINI("hbsz", "selfilepath", spath, Application.StartupPath + "\sz.ini")
             fgfiletext.Text = OpenFileDialog1.FileName
         End If

@@ -76,17 +76,13 @@ Public Class ClearMacroTests
         End Using
     End Function
 
-    Private Shared Function Win(p As String) As String
-        Return p.Replace("/", "\")
-    End Function
-
     <Fact>
     Public Sub PickedFilesLoseHiddenSheetsMacrosAndHiddenNames()
         Dim dir As String = Books.NewFolder()
         Dim xlsm As String = Macro(Path.Combine(dir, "宏.xlsm")), xls As String = Macro(Path.Combine(dir, "宏.xls")), plain As String = Path.Combine(dir, "无宏.xlsx")
         Books.Make(plain, ("数据", Data))
         Try
-            Using f As main = Window.Open(), d As New Dialogs(Win(xlsm) & "|" & Win(xls) & "|" & Win(plain), "OK", "Yes", "Yes", "Yes", "Yes", "Yes")
+            Using f As main = Window.Open(), d As New Dialogs(xlsm & "|" & xls & "|" & plain, "OK", "Yes", "Yes", "Yes", "Yes", "Yes")
                 Window.Handle(f, "clearbt_Click")
                 Window.Handle(f, "Label53_Click_3")
                 f.delmacrocheck.Checked = True

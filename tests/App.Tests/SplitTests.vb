@@ -13,21 +13,16 @@ Public Class SplitTests
         Return file
     End Function
 
-    ' A path as Windows writes it (the pickers cut the folder at the last "\").
-    Private Shared Function Win(p As String) As String
-        Return p.Replace("/", "\")
-    End Function
-
     <Fact>
     Public Sub ByRowCountWithTheFileAndFolderPicked()
         Dim out As String = Books.NewFolder(), file As String = Source(Books.NewFolder())
         Try
-            Using f As main = Window.Open(), d As New Dialogs(Win(file), Win(out))
+            Using f As main = Window.Open(), d As New Dialogs(file, out)
                 Window.Handle(f, "fgbt_Click")
                 Window.Handle(f, "Button9_Click")
                 Window.Handle(f, "Button10_Click")
-                Assert.Equal(Win(file), f.fgfiletext.Text)
-                Assert.Equal(Win(out), f.fgsavedir.Text)
+                Assert.Equal(file, f.fgfiletext.Text)
+                Assert.Equal(out, f.fgsavedir.Text)
                 f.fgrow.Text = "10"
                 f.fgsavefile.Text = "部分"
                 f.fgtorow()
