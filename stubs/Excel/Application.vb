@@ -1,11 +1,5 @@
 ' Stands in for Excel's object model (Microsoft.Office.Interop.Excel) over NPOI 2.4.1:
 ' the application, its workbook collection and the enumerations the program uses.
-Imports System.IO
-Imports System.Runtime.InteropServices
-Imports NPOI.SS.UserModel
-Imports NPOI.HSSF.UserModel
-Imports NPOI.XSSF.UserModel
-Imports NPOI.POIFS.FileSystem
 
 Namespace Microsoft.Office.Interop.Excel
     Public Enum XlSearchDirection

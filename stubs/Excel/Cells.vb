@@ -1,16 +1,5 @@
 ' Stands in for Excel's object model (Microsoft.Office.Interop.Excel) over NPOI 2.4.1:
 ' how Excel reads, writes, shows, copies and pastes cell contents, styles and formulas.
-Imports System.Globalization
-Imports System.IO
-Imports System.Runtime.CompilerServices
-Imports System.Text
-Imports System.Text.RegularExpressions
-Imports NPOI.SS.UserModel
-Imports NPOI.SS.Formula
-Imports NPOI.SS.Formula.PTG
-Imports NPOI.HSSF.UserModel
-Imports NPOI.XSSF.UserModel
-Imports NPOI.OpenXmlFormats.Spreadsheet
 
 Namespace Microsoft.Office.Interop.Excel
     ' One copied cell: its place in the block, its source position, stored value, formula and style.

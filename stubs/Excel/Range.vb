@@ -1,9 +1,5 @@
 ' Stands in for Excel's object model (Microsoft.Office.Interop.Excel) over NPOI 2.4.1:
 ' a block of cells on a worksheet (1-based, absolute), with values, find, copy/paste and filters.
-Imports System.Linq
-Imports System.Runtime.InteropServices
-Imports System.Text.RegularExpressions
-Imports NPOI.SS.UserModel
 
 Namespace Microsoft.Office.Interop.Excel
     Public Class Range

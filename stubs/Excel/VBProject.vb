@@ -1,13 +1,6 @@
 ' Stands in for Excel's object model (Microsoft.Office.Interop.Excel) over NPOI 2.4.1:
 ' a workbook's VBA project (Workbook.VBProject), read from the file's own VBA storage
 ' (MS-OVBA); a project emptied of all code is left out when the workbook is saved.
-Imports System.IO
-Imports System.Linq
-Imports System.Runtime.InteropServices
-Imports System.Text
-Imports NPOI.HSSF.UserModel
-Imports NPOI.POIFS.FileSystem
-Imports NPOI.XSSF.UserModel
 
 Namespace Microsoft.Office.Interop.Excel
     Public Class VBProject

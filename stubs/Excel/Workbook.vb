@@ -1,10 +1,5 @@
 ' Stands in for Excel's object model (Microsoft.Office.Interop.Excel) over NPOI 2.4.1:
 ' a workbook, its sheet collection and its defined names; saving writes real files.
-Imports System.IO
-Imports System.Runtime.InteropServices
-Imports NPOI.SS.UserModel
-Imports NPOI.HSSF.UserModel
-Imports NPOI.XSSF.UserModel
 
 Namespace Microsoft.Office.Interop.Excel
     Public Interface _Workbook

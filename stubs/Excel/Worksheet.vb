@@ -1,9 +1,5 @@
 ' Stands in for Excel's object model (Microsoft.Office.Interop.Excel) over NPOI 2.4.1:
 ' a worksheet (an NPOI sheet) with its cells, used range, paste, copy, filter and delete.
-Imports System.Runtime.InteropServices
-Imports NPOI.SS.UserModel
-Imports NPOI.SS.Util
-Imports NPOI.XSSF.UserModel
 
 Namespace Microsoft.Office.Interop.Excel
     Public Interface _Worksheet

@@ -1,8 +1,6 @@
 ' Stand-in for System.Management (WMI), whose Mono build throws NotImplementedException.
 ' It answers the two queries the programs make from this machine's /proc and /sys:
 ' Win32_Processor (ProcessorId) and Win32_NetworkAdapterConfiguration (IPEnabled, MACAddress).
-Imports System.Collections.Generic
-Imports System.IO
 
 Namespace System.Management
 

@@ -1,5 +1,3 @@
-Imports NPOI.SS.UserModel
-
 ' Makes the input workbooks of a test and reads back what a job wrote, with NPOI.
 Public Module Books
     ' A folder of its own for one test's files.

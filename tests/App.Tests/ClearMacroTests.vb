@@ -1,6 +1,3 @@
-Imports NPOI.SS.UserModel
-Imports NPOI.POIFS.FileSystem
-
 ' The clear-macros panel (清除宏): files from Button7 or dropped on filelist2, threaddelmac (what Button6 starts).
 Public Class ClearMacroTests
     Private Shared ReadOnly Data As Object()() = {New Object() {"名称", "数量"}, New Object() {"甲", 1.0}, New Object() {"乙", 2.0}}

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 '' Answers the message boxes and file or folder dialogs that a job opens, as a user would, and keeps what the boxes said.
 Public Class Dialogs
     Implements IDisposable

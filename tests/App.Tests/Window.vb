@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ' Opens the main window as the program does and calls its handlers as a user's clicks would.
 Public Module Window
     ' The window after its Load and first Activated, with the scheme of curhbsz.ini on it.
