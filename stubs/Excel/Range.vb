@@ -261,11 +261,7 @@ Namespace Microsoft.Office.Interop.Excel
             If Ws.FilterArea <> area Then Ws.Criteria.Clear()
             Ws.FilterArea = area
             If Given(Field) Then Ws.Criteria(CInt(Field)) = If(Given(Criteria1), CStr(Criteria1), Nothing)
-            For Each r In Ws.Filtered
-                Dim row = sh.GetRow(r - 1)
-                If row IsNot Nothing Then row.ZeroHeight = False
-            Next
-            Ws.Filtered.Clear()
+            Ws.ShowFiltered()
             For r = R1 + 1 To Math.Min(R2, sh.LastRowNum + 1)
                 For Each kv In Ws.Criteria
                     If kv.Value IsNot Nothing AndAlso Not Meets(CellText(Ws, GetCell(sh, r, C1 + kv.Key - 1, False), True), kv.Value) Then

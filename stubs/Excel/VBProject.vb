@@ -199,13 +199,12 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class VBComponent
-        Private ReadOnly prj As VBProject
         Friend ReadOnly Lines As List(Of String)
         Private ReadOnly kind As Integer
         Private ReadOnly cm As CodeModule
 
         Friend Sub New(prj As VBProject, name As String, kind As Integer, lines As List(Of String))
-            Me.prj = prj : Me.kind = kind : Me.Lines = lines
+            Me.kind = kind : Me.Lines = lines
             cm = New CodeModule(Me, prj)
         End Sub
 

@@ -76,7 +76,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Names As Names
             Get
-                Return New Names(Me, B)
+                Return New Names(Me)
             End Get
         End Property
 
@@ -261,25 +261,24 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Names
-        Private ReadOnly wb As Workbook, bk As IWorkbook
+        Private ReadOnly wb As Workbook
 
-        Friend Sub New(wb As Workbook, bk As IWorkbook)
-            Me.wb = wb : Me.bk = bk
+        Friend Sub New(wb As Workbook)
+            Me.wb = wb
         End Sub
 
         Public ReadOnly Property Count As Integer
             Get
-                Dim unused = wb.B
-                Return bk.NumberOfNames
+                Return wb.B.NumberOfNames
             End Get
         End Property
 
         ' 1-based index.
         Public Function Item(Optional Index As Object = Nothing, Optional IndexLocal As Object = Nothing, Optional RefersTo As Object = Nothing) As Name
-            Dim unused = wb.B
+            Dim b = wb.B
             Dim i = CInt(Index)
-            If i < 1 OrElse i > bk.NumberOfNames Then Throw New COMException("Invalid index.", &H8002000B)
-            Return New Name(wb, bk.GetNameAt(i - 1))
+            If i < 1 OrElse i > b.NumberOfNames Then Throw New COMException("Invalid index.", &H8002000B)
+            Return New Name(wb, b.GetNameAt(i - 1))
         End Function
     End Class
 

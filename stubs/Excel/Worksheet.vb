@@ -65,6 +65,15 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ' Shows again the rows that AutoFilter hid.
+        Friend Sub ShowFiltered()
+            For Each r In Filtered
+                Dim row = Sh.GetRow(r - 1)
+                If row IsNot Nothing Then row.ZeroHeight = False
+            Next
+            Filtered.Clear()
+        End Sub
+
         Private Function OthersVisible() As Boolean
             For Each w In Wb.List
                 If w IsNot Me AndAlso w.Visible = XlSheetVisibility.xlSheetVisible Then Return True
@@ -133,11 +142,8 @@ Namespace Microsoft.Office.Interop.Excel
             Set(value As Boolean)
                 If value Then Throw New COMException("Unable to set the AutoFilterMode property of the Worksheet class", &H800A03EC)
                 Dim sh0 = Sh
-                For Each r In Filtered
-                    Dim row = sh0.GetRow(r - 1)
-                    If row IsNot Nothing Then row.ZeroHeight = False
-                Next
-                Filtered.Clear() : Criteria.Clear() : FilterArea = Nothing
+                ShowFiltered()
+                Criteria.Clear() : FilterArea = Nothing
                 Dim x = TryCast(sh0, XSSFSheet)
                 Dim ct = If(x Is Nothing, Nothing, CType(Inner(x, "GetCTWorksheet"), NPOI.OpenXmlFormats.Spreadsheet.CT_Worksheet))
                 If ct IsNot Nothing AndAlso ct.autoFilter IsNot Nothing Then

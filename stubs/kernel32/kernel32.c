@@ -53,7 +53,7 @@ static char *read_all(const char *path) {
    line spans the writer needs: where the section ends and where the key's line starts/ends. */
 static char *find_key(char *text, const char *section, const char *key,
                       char **sec_end, char **line_start, char **line_end) {
-    char *p = text, *found = NULL;
+    char *p = text;
     int in_sec = 0;
     *sec_end = NULL; *line_start = *line_end = NULL;
     while (*p) {
@@ -64,8 +64,7 @@ static char *find_key(char *text, const char *section, const char *key,
         t = trim(line);
         if (*t == '[') {
             char *close = strchr(t, ']');
-            if (in_sec && !found) { return NULL; }
-            if (in_sec) break;
+            if (in_sec) return NULL;
             if (close) { *close = 0; in_sec = strcasecmp(trim(t + 1), section) == 0; }
             if (in_sec) *sec_end = end;
         } else if (in_sec) {
@@ -75,14 +74,13 @@ static char *find_key(char *text, const char *section, const char *key,
                 *eq = 0;
                 if (strcasecmp(trim(t), key) == 0) {
                     *line_start = p; *line_end = end;
-                    found = p + (eq + 1 - line);
-                    return found;
+                    return p + (eq + 1 - line);
                 }
             }
         }
         p = end;
     }
-    return found;
+    return NULL;
 }
 
 static int get_value(const char *section, const char *key, const char *def,
