@@ -6,6 +6,8 @@ Public Class Dialogs
     Private ReadOnly replies As Queue(Of String)
     Private ReadOnly timer As New Timer With {.Interval = 30}
     Private settling As Integer
+    ' Done in the step that answers the next message box, before its answer: a click the user makes while the box is up.
+    Public WhileUp As Action
 
     ' Each box or dialog takes the next reply: a message box's button ("OK", "Yes", "No", "Cancel"; "OK" once they run out),
     ' a file dialog's file name(s) ("a.xls" or "a.xls|b.xls"), a folder dialog's folder; "Cancel" cancels a dialog;
@@ -22,6 +24,9 @@ Public Class Dialogs
                 f.Tag = "answered"
                 Messages.Add(CStr(Field(f, "msgbox_text")))
                 Dim reply As String = If(replies.Count > 0, replies.Dequeue(), "OK")
+                Dim click As Action = WhileUp
+                WhileUp = Nothing
+                If click IsNot Nothing Then click()
                 For Each c As Control In f.Controls
                     If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = reply Then CType(c, Button).PerformClick()
                 Next

@@ -103,15 +103,9 @@ Public Class SplitTests
     <Fact>
     Public Sub StopDuringARunWritesNoFurtherFile()
         Dim out As String = Books.NewFolder()
-        Using f As main = Window.Open(), d As New Dialogs(), stopper As New Timer With {.Interval = 10}
+        Using f As main = Window.Open(), d As New Dialogs()
             ' 停止 is clicked while the run's first message box is up.
-            AddHandler stopper.Tick, Sub()
-                                         If Application.OpenForms.Cast(Of Form).Any(Function(x) x.GetType().Name = "MessageBoxForm" AndAlso x.Visible) Then
-                                             stopper.Stop()
-                                             Window.Handle(f, "tzfgbt_Click")
-                                         End If
-                                     End Sub
-            stopper.Start()
+            d.WhileUp = Sub() Window.Handle(f, "tzfgbt_Click")
             f.fgfiletext.Text = Source(Books.NewFolder())
             f.fgsavedir.Text = out
             f.fgrow.Text = "5"
