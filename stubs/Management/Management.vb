@@ -53,7 +53,8 @@ Namespace System.Management
             Dim found As New List(Of ManagementObject)
             If queryString.IndexOf("Win32_Processor", StringComparison.OrdinalIgnoreCase) >= 0 Then
                 For Each cpu As String In File.ReadAllText("/proc/cpuinfo").Split(New String() {vbLf & vbLf}, StringSplitOptions.RemoveEmptyEntries)
-                    found.Add(New ManagementObject("ProcessorId", ProcessorId(cpu)))
+                    Dim id As String = ProcessorId(cpu)
+                    If id IsNot Nothing Then found.Add(New ManagementObject("ProcessorId", id))
                 Next
             ElseIf queryString.IndexOf("Win32_NetworkAdapterConfiguration", StringComparison.OrdinalIgnoreCase) >= 0 Then
                 For Each dev As String In Directory.GetDirectories("/sys/class/net")
@@ -67,24 +68,34 @@ Namespace System.Management
             Return New ManagementObjectCollection(found)
         End Function
 
-        ' The processor's CPUID signature (leaf 1: EDX feature bits, then EAX) as 16 hex digits.
+        ' The processor's CPUID signature (leaf 1: EDX feature bits, then EAX) as 16 hex digits; on Arm its feature
+        ' bits as the kernel numbers them (HWCAP), then its MIDR. Nothing for a block without processor fields.
         Private Shared Function ProcessorId(ByVal cpu As String) As String
             Dim fields As New Dictionary(Of String, String)
             For Each line As String In cpu.Split(CChar(vbLf))
                 Dim p As Integer = line.IndexOf(":"c)
                 If p > 0 Then fields(line.Substring(0, p).Trim()) = line.Substring(p + 1).Trim()
             Next
+            If fields.ContainsKey("CPU implementer") Then
+                Dim midr As Long = (Convert.ToInt64(fields("CPU implementer"), 16) << 24) Or (Convert.ToInt64(fields("CPU variant"), 16) << 20) Or ((CLng(Val(fields("CPU architecture"))) And &HF) << 16) Or (Convert.ToInt64(fields("CPU part"), 16) << 4) Or CLng(Val(fields("CPU revision")))
+                Return FeatureBits(fields("Features"), {"fp", "asimd", "evtstrm", "aes", "pmull", "sha1", "sha2", "crc32", "atomics", "fphp", "asimdhp", "cpuid", "asimdrdm", "jscvt", "fcma", "lrcpc", "dcpop", "sha3", "sm3", "sm4", "asimddp", "sha512", "sve", "asimdfhm", "dit", "uscat", "ilrcpc", "flagm", "ssbs", "sb", "paca", "pacg"}) & midr.ToString("X8")
+            End If
+            If Not fields.ContainsKey("cpu family") Then Return Nothing
             Dim family As Integer = CInt(Val(fields("cpu family")))
             Dim model As Integer = CInt(Val(fields("model")))
             Dim stepping As Integer = CInt(Val(fields("stepping")))
             Dim eax As Long = stepping Or ((model And &HF) << 4) Or (Math.Min(family, 15) << 8) Or ((model >> 4) << 16) Or (Math.Max(family - 15, 0) << 20)
-            Dim names() As String = {"fpu", "vme", "de", "pse", "tsc", "msr", "pae", "mce", "cx8", "apic", "", "sep", "mtrr", "pge", "mca", "cmov", "pat", "pse36", "pn", "clflush", "", "dts", "acpi", "mmx", "fxsr", "sse", "sse2", "ss", "ht", "tm", "ia64", "pbe"}
-            Dim flags As New HashSet(Of String)(fields("flags").Split(" "c))
-            Dim edx As Long = 0
+            Return FeatureBits(fields("flags"), {"fpu", "vme", "de", "pse", "tsc", "msr", "pae", "mce", "cx8", "apic", "", "sep", "mtrr", "pge", "mca", "cmov", "pat", "pse36", "pn", "clflush", "", "dts", "acpi", "mmx", "fxsr", "sse", "sse2", "ss", "ht", "tm", "ia64", "pbe"}) & eax.ToString("X8")
+        End Function
+
+        ' Bit n set where the feature list holds names(n), as 8 hex digits.
+        Private Shared Function FeatureBits(ByVal list As String, ByVal names() As String) As String
+            Dim flags As New HashSet(Of String)(list.Split(" "c))
+            Dim bits As Long = 0
             For bit As Integer = 0 To 31
-                If flags.Contains(names(bit)) Then edx = edx Or (1L << bit)
+                If flags.Contains(names(bit)) Then bits = bits Or (1L << bit)
             Next
-            Return edx.ToString("X8") & eax.ToString("X8")
+            Return bits.ToString("X8")
         End Function
     End Class
 
