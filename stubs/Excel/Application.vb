@@ -51,9 +51,19 @@ Namespace Microsoft.Office.Interop.Excel
         ' Find remembers LookAt, LookIn, SearchOrder and MatchCase between calls, as Excel does.
         Friend FindLookAt As Integer = XlLookAt.xlPart, FindLookIn As Integer = -4123, FindOrder As Integer = 1, FindCase As Boolean
 
+        Private Shared live As Integer
+
         Public Sub New()
             books = New Workbooks(Me)
+            Threading.Interlocked.Increment(live)
         End Sub
+
+        ' How many applications were made and not quit: the Excel processes a user would see running.
+        Public Shared ReadOnly Property Running As Integer
+            Get
+                Return live
+            End Get
+        End Property
 
         Friend Sub Alive()
             If quitted Then Throw New COMException("The object invoked has disconnected from its clients.", &H80010108)
@@ -112,6 +122,7 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             Clip = Nothing
             quitted = True
+            Threading.Interlocked.Decrement(live)
         End Sub
     End Class
 
