@@ -66,9 +66,9 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            ' If the index box has text, its list is used even when the name option is checked.
-            ' Entries are later matched as "@item@", so each one must match a whole item.
-            If zdhbtext1.Text <> "" Then
+            ' The list of the chosen option is used. Entries are later matched as "@item@", so each
+            ' one must match a whole item.
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)
@@ -90,9 +90,9 @@ Partial Public Class main
             kshbbtgroupenable()
             Exit Sub
         End If
-        zbnumb = LTrim(RTrim(hbendrow.Text))
+        zbnumb = Val(LTrim(RTrim(hbendrow.Text)))
         If LTrim(RTrim(hbprorow.Text)) <> "" Then
-            prowsnum = LTrim(RTrim(hbprorow.Text))
+            prowsnum = Val(LTrim(RTrim(hbprorow.Text)))
         End If
         If LTrim(RTrim(hbfilename.Text)) = "" Then
             MsgBox("请设置合并后的文件名！", MsgBoxStyle.Critical, "Excel合并精灵")
@@ -101,6 +101,9 @@ Partial Public Class main
         Else
             efilename = LTrim(RTrim(hbfilename.Text))
         End If
+        ' From here until the merge loop starts, any error, including a folder that can't be made
+        ' or failing to start Excel, goes to ExcelappError.
+        On Error GoTo ExcelappError
         ' With the default folder, an old default output file is deleted first.
         If LTrim(RTrim(hbsavedir.Text)) = "c:\exceldata" Then
             If IO.Directory.Exists("c:\exceldata") = False Then
@@ -112,9 +115,6 @@ Partial Public Class main
             IO.Directory.CreateDirectory(hbsavedir.Text)
         End If
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
-        ' Until the merge loop starts, any error, including failing to start Excel, goes to
-        ' ExcelappError.
-        On Error GoTo ExcelappError
         Dim exlapp As New Microsoft.Office.Interop.Excel.Application
         Dim mylxr As Workbook, mylsht As Worksheet, sht As Worksheet, sht1 As Worksheet
         Dim mygzb As Workbook
@@ -159,9 +159,6 @@ Partial Public Class main
         savek = -1
         While filelistbox.Items.Count > 0
             ik = ik + 1
-' The output is split by jumping back here. Item 0 has not been removed, so the same file is
-' merged again from its first sheet into the new workbook, using the same report row.
-OUTZZ1:
             myrow = Mid(filelistbox.Items(0), InStrRev(filelistbox.Items(0), "\") + 1, Len(filelistbox.Items(0)) - InStrRev(filelistbox.Items(0), "\"))
             ' Report row 1 holds the headers, so file n goes on row n+2. It stays "失败" until at
             ' least one sheet is pasted.
@@ -259,7 +256,7 @@ OUTZZ1:
                         m = prowsnum
                     End If
                 End If
-                If m <= 0 Then
+                If m <= 0 Or m < sheetrowsnum Then
                     GoTo ot1
                 End If
                 On Error Resume Next
@@ -279,11 +276,13 @@ OUTZZ1:
                         m = (zdjwcs - 1) + sheetrowsnum
                     End If
                 End If
+' The output is split by jumping back here: the current sheet is copied again into the new workbook.
+OUTZZ1:
                 sht.Range(sht.Cells(aa, 1), sht.Cells(m, chj)).Copy()
                 ' The paste fills rows saverow to saverow+m-aa. If that reaches the sheet's row
                 ' limit, the current part is saved with a numeric suffix and a fresh workbook is
-                ' started.
-                If saverow + m - aa + 1 < saverowlimit Then
+                ' started; a fresh workbook takes the sheet whole.
+                If saverow + m - aa + 1 < saverowlimit Or saverow = 1 Then
                     If hbnrradio.Checked = True Then
                         sht1.Paste(sht1.Range(sht1.Cells(saverow, 1), sht1.Cells(saverow + m - aa, chj)))
                     End If
@@ -316,7 +315,7 @@ OUTZZ1:
                 ' saverow becomes 47.
                 saverow = saverow + m - aa + 1
 
-                mylsht.Cells(ik + 2, 2) = "成功"
+                If Err.Number = 0 Then mylsht.Cells(ik + 2, 2) = "成功"
                 If Combo2.SelectedIndex >= 0 Then
                     '如果设置去空行
                     efilename = Convert.ToString(sht1.Cells(saverow, Combo2.SelectedIndex + 1).Value)
@@ -346,7 +345,6 @@ ot1:
             mygzb.Close()
             filelistbox.Items.RemoveAt(0)
         End While
-        On Error GoTo ExcelsaveError
 ' The stop flag also arrives here. The open source workbook is closed and whatever has been merged
 ' so far is saved.
 ReturnAG:
@@ -358,6 +356,7 @@ ReturnAG:
             mygzb.Application.CutCopyMode = False
             mygzb.Close()
         End If
+        On Error GoTo ExcelsaveError
         mylsht.Cells.EntireColumn.AutoFit()
         ' After splits, the last part takes the next suffix. Example: parts 0 and 1 were saved, so
         ' this one gets 2.
@@ -396,6 +395,8 @@ ReturnAG:
             kshbbtgroupenable()
             Exit Sub
         End If
+        myxcb.Close()
+        exlapp.Quit()
         kshbbtgroupenable()
         Exit Sub
 ExcelsaveError:
@@ -405,6 +406,7 @@ ExcelsaveError:
         Exit Sub
 ExcelappError:
         MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If exlapp IsNot Nothing Then exlapp.Quit()
         kshbbtgroupenable()
         Exit Sub
     End Sub

@@ -66,9 +66,8 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            ' The sheet-number box takes precedence whenever it holds text, whichever radio button
-            ' is checked.
-            If zdhbtext1.Text <> "" Then
+            ' The box of the checked radio button gives the list.
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)
@@ -98,11 +97,11 @@ Partial Public Class main
             kshbbtgroupenable()
             Exit Sub
         Else
-            mustsavedata = LTrim(RTrim(hbendrow.Text))
+            mustsavedata = Val(LTrim(RTrim(hbendrow.Text)))
         End If
         Dim proknownrows As Long
         If LTrim(RTrim(hbprorow.Text)) <> "" Then
-            proknownrows = CLng(LTrim(RTrim(hbprorow.Text)))
+            proknownrows = Val(LTrim(RTrim(hbprorow.Text)))
         End If
 
         If LTrim(RTrim(hbfilename.Text)) = "" Then
@@ -304,7 +303,7 @@ Partial Public Class main
                         recordendrow = proknownrows
                     End If
                 End If
-                If recordendrow <= 0 Then GoTo outsheet
+                If recordendrow <= 0 Or recordendrow < insheetnum Then GoTo outsheet
                 On Error Resume Next
                 zhb = Combo1.SelectedIndex + 1
                 ' The first file copies from row 1 so its header rows are kept; later files start
@@ -342,6 +341,8 @@ Partial Public Class main
                 ' Later files paste on the row after the last kept row; the first file pastes at
                 ' the found row itself.
                 If j > 0 Then masterrecordcount = masterrecordcount + 1
+                ' Only an error of the copy or paste below keeps the file's "失败" mark.
+                Err.Clear()
                 mastersheet.Range(mastersheet.Cells(zhbstart, 1), mastersheet.Cells(recordendrow, zhb)).Copy()
                 ' E.g. target row 100 receiving rows 3..50 needs 100+50-3+1 = 148 below the sheet
                 ' capacity.
@@ -375,7 +376,7 @@ Partial Public Class main
                 End If
                 ' Advances past the rows just pasted so the next block appends after them.
                 masterrecordcount = masterrecordcount + recordendrow - zhbstart + 1
-                reportsheet.Cells(j + 2, 2) = "成功"
+                If Err.Number = 0 Then reportsheet.Cells(j + 2, 2) = "成功"
                 ' Column widths come only from the first file's sheets.
                 If j = 0 Then
                     For inrecordcount = 1 To zhb
@@ -390,8 +391,6 @@ outsheet:
             openwb.Close()
         Next j
 
-        ' From here on, errors mean a save failure and jump to handle.
-        On Error GoTo handle
 ' Reached after the loop, or by jump on stop or overflow. In those two cases the current source
 ' workbook is still open and is closed here.
 quitshowsheet:
@@ -404,6 +403,8 @@ quitshowsheet:
             openwb.Application.CutCopyMode = False
             openwb.Close()
         End If
+        ' From here on, errors mean a save failure and jump to handle.
+        On Error GoTo handle
         reportsheet.Cells.EntireColumn.AutoFit()
         ' Worksheet.SaveAs saves the whole containing workbook, templatewb, under the chosen name.
         tempsheet.SaveAs(mergefilename)
@@ -434,6 +435,8 @@ quitshowsheet:
                 kshbbtgroupenable()
                 Exit Sub
             End If
+            templatewb.Close()
+            Excelapp.Quit()
             kshbbtgroupenable()
         End If
         Exit Sub
@@ -445,6 +448,7 @@ handle:
         Exit Sub
 handle2:
         MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If Excelapp IsNot Nothing Then Excelapp.Quit()
         kshbbtgroupenable()
         Exit Sub
     End Sub

@@ -86,7 +86,7 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            If zdhbtext1.Text <> "" Then
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)
@@ -109,13 +109,12 @@ Partial Public Class main
             kshbbtgroupenable()
             Exit Sub
         Else
-            ' Number of trailing rows left out of each sheet; the text is converted implicitly, so
-            ' it must be a whole number.
-            l = LTrim(RTrim(hbendrow.Text))
+            ' Number of trailing rows left out of each sheet; text that is not a number counts as 0.
+            l = Val(LTrim(RTrim(hbendrow.Text)))
         End If
 
         If LTrim(RTrim(hbprorow.Text)) <> "" Then
-            i = LTrim(RTrim(hbprorow.Text))
+            i = Val(LTrim(RTrim(hbprorow.Text)))
         End If
 
         If LTrim(RTrim(hbfilename.Text)) = "" Then
@@ -292,7 +291,7 @@ Partial Public Class main
                     sheetcol = i
                 End If
 
-                If sheetcol <= 0 Then
+                If sheetcol <= 0 Or sheetcol < startrow Then
                     GoTo lsaskssj
                 End If
                 On Error Resume Next
@@ -341,7 +340,7 @@ Partial Public Class main
 
                 End If
                 hdhbsheetrow = hdhbsheetrow + sheetcol - strcopybegin + 1
-                Sheet2.Cells(j + 2, 2) = "成功"
+                If Err.Number = 0 Then Sheet2.Cells(j + 2, 2) = "成功"
 
                 ' hdhbsheetrow already points past the pasted block, so this always steps back at
                 ' least once; it keeps moving up while the key column is blank, never below
@@ -385,7 +384,6 @@ lsask:
             Workbook1.Close()
         Next
 
-        On Error GoTo hberr
 hbEND:
         ' When the merge stops early, the source workbook still open is closed here.
         If stophbbz = True Then
@@ -399,6 +397,7 @@ hbEND:
 
             Workbook1.Close()
         End If
+        On Error GoTo hberr
         Sheet2.Cells.EntireColumn.AutoFit()
 
 
@@ -427,6 +426,7 @@ hberr:
         Exit Sub
 APPERR:
         MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If exapp IsNot Nothing Then exapp.Quit()
         kshbbtgroupenable()
         Exit Sub
 DYMSG:

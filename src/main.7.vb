@@ -63,8 +63,8 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            ' The sequence box wins whenever it has text, even when merging by name is selected.
-            If zdhbtext1.Text <> "" Then
+            ' The box of the selected option gives the list.
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)
@@ -81,20 +81,20 @@ Partial Public Class main
             kshbbtgroupenable()
             Exit Sub
         Else
-            ' The text is converted to Long here, before any On Error is set, so non-numeric input
-            ' raises out of this method.
-            hbstartrw = LTrim(RTrim(hbstartrow.Text))
+            ' Read as a number before any On Error is set: a list such as "2,3" gives its first
+            ' number, text that is not a number 0.
+            hbstartrw = Val(LTrim(RTrim(hbstartrow.Text)))
         End If
         If LTrim(RTrim(hbendrow.Text)) = "" Then
             MsgBox("请设置每个工作表末尾的几行不合并！", MsgBoxStyle.Critical, "Excel合并精灵")
             kshbbtgroupenable()
             Exit Sub
         Else
-            hbendrw = LTrim(RTrim(hbendrow.Text))
+            hbendrw = Val(LTrim(RTrim(hbendrow.Text)))
         End If
         ' Left empty, hbprorw stays 0 and is never used.
         If LTrim(RTrim(hbprorow.Text)) <> "" Then
-            hbprorw = LTrim(RTrim(hbprorow.Text))
+            hbprorw = Val(LTrim(RTrim(hbprorow.Text)))
         End If
         If LTrim(RTrim(hbfilename.Text)) = "" Then
             MsgBox("请设置合并后的文件名！", MsgBoxStyle.Critical, "Excel合并精灵")
@@ -282,6 +282,8 @@ Partial Public Class main
                                 ssh = hbwb.Sheets.Add(, hbwb.Sheets(hbwb.Sheets.Count))
                                 '把结果表设置到最后一个结果表
                                 ssh.Name = LTrim(RTrim(Str(hbwb.Sheets.Count)))
+                                ' error1 is only for adding the sheet; later failures skip as before.
+                                On Error Resume Next
                             Else
                                 ssh = hbwb.Sheets(lastcz)
                                 ssh.Name = LTrim(RTrim(Str(lastcz)))
@@ -322,7 +324,7 @@ Partial Public Class main
                             ' Py1 becomes the row after the pasted block. Pasting 47 rows from row
                             ' 1 gives 48.
                             Py1 = Py1 + sgs - pcolumn + 1
-                            xinsh.Cells(ix + 2, 2) = "成功"
+                            If Err.Number = 0 Then xinsh.Cells(ix + 2, 2) = "成功"
                             '去掉空行
                             If Combo2.SelectedIndex >= 0 Then
                                 textstr = Convert.ToString(ssh.Cells(Py1, Combo2.SelectedIndex + 1).Value)
@@ -353,8 +355,6 @@ Partial Public Class main
             bk.Application.CutCopyMode = False
             bk.Close()
         Next ix
-        ' Errors while saving from here go to error2.
-        On Error GoTo error2
 ' Reached after the file loop, or early on stop or overflow. Only the early paths leave bk open.
 treturn:
         If stophbbz = True Then
@@ -365,11 +365,12 @@ treturn:
             bk.Application.CutCopyMode = False
             bk.Close()
         End If
+        ' Errors while saving from here go to error2.
+        On Error GoTo error2
         '调整实际大小
         xinsh.Cells.EntireColumn.AutoFit()
-        ' SaveAs on a worksheet saves its whole workbook, so this writes every merged sheet in
-        ' hbwb.
-        ssh.SaveAs(savebkdir)
+        ' Saves every merged sheet in hbwb (ssh is unset when no sheet was merged).
+        hbwb.SaveAs(savebkdir)
         xinwb.SaveAs(myexf & "合并结果报告")
         xinwb.Application.DisplayAlerts = True
         If hbwcopen.Checked = True Then
@@ -398,6 +399,8 @@ treturn:
             kshbbtgroupenable()
             Exit Sub
         End If
+        hbwb.Close()
+        oexcelapp.Quit()
         kshbbtgroupenable()
         Exit Sub
 error2:
@@ -407,6 +410,7 @@ error2:
         Exit Sub
 errorline:
         MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If oexcelapp IsNot Nothing Then oexcelapp.Quit()
         kshbbtgroupenable()
         Exit Sub
 error1:

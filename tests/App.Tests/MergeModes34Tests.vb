@@ -72,13 +72,34 @@ Public Class MergeModes34Tests
         Assert.Equal({H3, R(1.0, "x1", 10.0), R(2.0, "x2", 20.0), R(7.0, "y7", 70.0), R(8.0, "y8", 80.0)}, Out("合并q1.report.xlsx"))
     End Sub
 
+    ' Names chosen while the number box still holds a list; text in 末尾几行 that is no number counts as 0; a sheet whose
+    ' rows left out at the end end above its start row gives nothing (三月: last row 3, 2 left out, start row 2).
+    <Fact>
+    Public Sub Mode3NamedSheetsAndRowsLeftOut()
+        For Each endRows In {"x", "2"}
+            Using f As main = Form("a.xlsx"), d As New Dialogs()
+                f.dwjhbradio.Checked = True
+                f.zdhb2.Checked = True
+                f.zdhbtext1.Text = "2"
+                f.zdhbtext2.Text = "一月,三月"
+                f.hbstartrow.Text = "1,2,2"
+                f.hbendrow.Text = endRows
+                f.dwjtoworkbook()
+            End Using
+            Assert.Equal(If(endRows = "x", A1to4.Concat({R(8.0, "c8", 80.0), R(9.0, "c9", 90.0)}), A1to4), Out("合并a.xlsx"))
+        Next
+    End Sub
+
     <Fact>
     Public Sub Mode4EverySheetIntoASheetOfItsOwnWithTheReport()
+        Dim running = Microsoft.Office.Interop.Excel.Application.Running
         Using f As main = Form("bad.xlsx", "a.xlsx", "b.xls", "c.csv"), d As New Dialogs()
             f.gzbhzradio.Checked = True
+            f.hbwcopen.Checked = False
             f.sheettogzb()
             Assert.Equal(2, d.Messages.Count)
         End Using
+        Assert.Equal(running, Microsoft.Office.Interop.Excel.Application.Running)
         ' 表头 (a used range of one row) gets no sheet; every sheet is taken from row 1.
         Assert.Equal({"1", "2", "3", "4"}, Books.SheetNames(Path.Combine(outDir, "合并后的excel文件.xlsx")))
         Assert.Equal(A1to4, Out("合并后的excel文件.xlsx", "1"))
@@ -88,9 +109,9 @@ Public Class MergeModes34Tests
         Assert.Equal({R("文件名", "合并结果"), R(Path.Combine(dir, "bad.xlsx"), "失败"), R(Path.Combine(dir, "a.xlsx"), "成功"), R(Path.Combine(dir, "b.xls"), "成功"), R(Path.Combine(dir, "c.csv"), "成功")}, Out("合并结果报告.xlsx"))
     End Sub
 
-    ' Chosen sheets by number; the start row raises the trial cap (rows 1 to 8) and drops a sheet that ends above it.
+    ' Chosen sheets by number or by name; the start row raises the trial cap (rows 1 to 8) and drops a sheet that ends above it.
     <Fact>
-    Public Sub Mode4SheetNumbersAndStartRow()
+    Public Sub Mode4SheetNumbersOrNamesAndStartRow()
         Using f As main = Form("a.xlsx", "b.xls"), d As New Dialogs()
             f.gzbhzradio.Checked = True
             f.zdhb1.Checked = True
@@ -102,16 +123,29 @@ Public Class MergeModes34Tests
         Assert.Equal(A1to4.Concat({R(5.0, "a5", 50.0), R(6.0, "a6", 60.0), R(7.0, "a7", 70.0)}), Out("合并后的excel文件.xlsx", "1"))
         Assert.Equal(B, Out("合并后的excel文件.xlsx", "2"))
         Assert.Equal({R("文件名", "合并结果"), R(Path.Combine(dir, "a.xlsx"), "成功"), R(Path.Combine(dir, "b.xls"), "成功")}, Out("合并结果报告.xlsx"))
+        ' Names, while the number box still holds its list; a start row list (as the other modes take it) gives its first.
+        Using f As main = Form("a.xlsx", "b.xls"), d As New Dialogs()
+            f.gzbhzradio.Checked = True
+            f.zdhb2.Checked = True
+            f.zdhbtext1.Text = "1,3"
+            f.zdhbtext2.Text = "三月,B"
+            f.hbstartrow.Text = "1,2"
+            f.sheettogzb()
+        End Using
+        Assert.Equal({H3, R(8.0, "c8", 80.0), R(9.0, "c9", 90.0)}, Out("合并后的excel文件.xlsx", "1"))
+        Assert.Equal(B, Out("合并后的excel文件.xlsx", "2"))
     End Sub
 
-    ' Once a result sheet has been added, a file that won't open ends the run with a message and nothing saved.
+    ' A file that won't open after a result sheet was added is skipped as a first one is: marked 失败, the rest merged and saved.
     <Fact>
-    Public Sub Mode4FileThatWontOpenAfterAnAddedSheetStopsTheRun()
-        Using f As main = Form("a.xlsx", "bad.xlsx"), d As New Dialogs()
+    Public Sub Mode4FileThatWontOpenAfterAnAddedSheetIsSkipped()
+        Using f As main = Form("a.xlsx", "bad.xlsx", "b.xls"), d As New Dialogs()
             f.gzbhzradio.Checked = True
             f.sheettogzb()
-            Assert.Equal("合并工作表数达到了Excel的最大值或者当前Excel文件打开失败！", d.Messages.Last())
+            Assert.Equal(2, d.Messages.Count)
         End Using
-        Assert.Empty(Directory.GetFiles(outDir))
+        Assert.Equal({"1", "2", "3"}, Books.SheetNames(Path.Combine(outDir, "合并后的excel文件.xlsx")))
+        Assert.Equal(B, Out("合并后的excel文件.xlsx", "3"))
+        Assert.Equal({R("文件名", "合并结果"), R(Path.Combine(dir, "a.xlsx"), "成功"), R(Path.Combine(dir, "bad.xlsx"), "失败"), R(Path.Combine(dir, "b.xls"), "成功")}, Out("合并结果报告.xlsx"))
     End Sub
 End Class
