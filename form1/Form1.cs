@@ -203,12 +203,17 @@ namespace ExcelMerge {
 									} catch {
 										// An existing trailing "(n)" is incremented rather than
 										// nested, so "Data(2)" becomes "Data(3)" and not
-										// "Data(2)(2)".
+										// "Data(2)(2)". A sheet name holds at most 31 characters,
+										// so a longer one is cut before its "(n)".
 										Match match = Regex.Match(sheetName, "\\(([0-9]*?)\\)$");
 										if (match.Success) {
 											sheetName = Regex.Replace(sheetName, "\\(([0-9]*?)\\)$", "(" + (int.Parse(match.Groups[1].Value) + 1).ToString() + ")");
 										} else {
 											sheetName += "(2)";
+										}
+										if (sheetName.Length > 31) {
+											match = Regex.Match(sheetName, "\\(([0-9]*?)\\)$");
+											sheetName = sheetName.Substring(0, 31 - match.Length) + match.Value;
 										}
 									}
 								}

@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using NPOI.SS.UserModel;
+using NPOI.XSSF.UserModel;
 using Xunit;
 using ExcelMerge;
 
@@ -32,6 +33,25 @@ public class Form1Tests : IDisposable {
 			CheckData(w.GetSheet("Data"), 0, "apple");
 			CheckData(w.GetSheet(sheets.Split(',')[sheets.Split(',').Length - 2]), 0, "plum");
 			Assert.Equal(new object[] { "x", null, null, "y" }, ColumnA(w.GetSheet("Notes")));
+		}
+	}
+
+	[Fact]
+	public void FileMergeNPOI_NumbersASheetNameOfFullLengthWithinTheLimit() {
+		string dir = Path.Combine(Data.Dir, "long"), name = "Quarterly sales summary 2024 Q1";   // 31 characters
+		Directory.CreateDirectory(dir);
+		foreach (string file in new[] { "a", "b" }) {
+			IWorkbook w = new XSSFWorkbook();
+			w.CreateSheet(name).CreateRow(0).CreateCell(0).SetCellValue(file);
+			using (FileStream s = File.Create(Path.Combine(dir, file + ".xlsx"))) w.Write(s);
+		}
+		using (Form1 f = Ui.Open()) {
+			f.Get<TextBox>("tb_Folder").Text = dir;
+			string said = f.Press("btn_FileMergeNPOI").Single();
+			Assert.Equal("成功合并到：" + Ui.Merged(), said);
+			IWorkbook w = Ui.Read(Ui.Merged());
+			Assert.Equal(new[] { name, "Quarterly sales summary 2024(2)" }, w.SheetNames());
+			Assert.Equal("b", w.GetSheetAt(1).Value(0, 0));
 		}
 	}
 
