@@ -166,6 +166,7 @@ namespace ExcelMerge {
 					NPOI.SS.UserModel.IRow iRow2 = null;
 					NPOI.SS.UserModel.ICell cell = null;
 					string sheetName = "";
+					Dictionary<string, NPOI.SS.UserModel.ICellStyle> dateStyles = new Dictionary<string, NPOI.SS.UserModel.ICellStyle>();
 					// The output format is fixed before any file is read. A single .xlsx file in
 					// the folder makes the combined workbook .xlsx.
 					if (flag) {
@@ -249,9 +250,17 @@ namespace ExcelMerge {
 											cell.SetCellType(cellType);
 											if (cellType == NPOI.SS.UserModel.CellType.Numeric) {
 												// Numeric cells with a date format are copied as
-												// DateTime so they keep their date meaning.
+												// DateTime with that format so they keep their date
+												// meaning. One style is made per format, as a
+												// workbook holds only so many styles.
 												if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(iCell)) {
 													cell.SetCellValue(iCell.DateCellValue);
+													string dataFormat = iCell.CellStyle.GetDataFormatString();
+													if (!dateStyles.ContainsKey(dataFormat)) {
+														dateStyles[dataFormat] = workbook2.CreateCellStyle();
+														dateStyles[dataFormat].DataFormat = workbook2.CreateDataFormat().GetFormat(dataFormat);
+													}
+													cell.CellStyle = dateStyles[dataFormat];
 												} else {
 													cell.SetCellValue(iCell.NumericCellValue);
 												}
@@ -414,6 +423,7 @@ namespace ExcelMerge {
 						NPOI.SS.UserModel.IRow iRow2 = null;
 						NPOI.SS.UserModel.ICell cell = null;
 						NPOI.SS.UserModel.ICell cell2 = null;
+						Dictionary<string, NPOI.SS.UserModel.ICellStyle> dateStyles = new Dictionary<string, NPOI.SS.UserModel.ICellStyle>();
 						if (Regex.IsMatch(text, "\\.xlsx$", RegexOptions.IgnoreCase)) {
 							workbook2 = new NPOI.XSSF.UserModel.XSSFWorkbook();
 							using (FileStream fileStream = File.Open(text, FileMode.Open)) {
@@ -465,6 +475,12 @@ namespace ExcelMerge {
 									if (cellType == NPOI.SS.UserModel.CellType.Numeric) {
 										if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(iCell)) {
 											cell.SetCellValue(iCell.DateCellValue);
+											string dataFormat = iCell.CellStyle.GetDataFormatString();
+											if (!dateStyles.ContainsKey(dataFormat)) {
+												dateStyles[dataFormat] = workbook2.CreateCellStyle();
+												dateStyles[dataFormat].DataFormat = workbook2.CreateDataFormat().GetFormat(dataFormat);
+											}
+											cell.CellStyle = dateStyles[dataFormat];
 										} else {
 											cell.SetCellValue(iCell.NumericCellValue);
 										}

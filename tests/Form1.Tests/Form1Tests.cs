@@ -15,6 +15,7 @@ public class Form1Tests : IDisposable {
 		Assert.Equal(new object[] { "Name", "Amount", "Date", "Total" }, Enumerable.Range(0, 4).Select(c => s.Value(top, c)));
 		Assert.Equal(new object[] { first, 3.0, DateUtil.GetExcelDate(Data.Day), "=B2*2" }, Enumerable.Range(0, 4).Select(c => s.Value(top + 1, c)));
 		Assert.Equal("pear", s.Value(top + 2, 0));
+		Assert.Equal("yyyy-mm-dd", s.GetRow(top + 1).GetCell(2).CellStyle.GetDataFormatString());   // still shown as a date
 	}
 
 	static object[] ColumnA(ISheet s) { return Enumerable.Range(0, s.LastRowNum + 1).Select(r => s.Value(r, 0) as string == "" ? null : s.Value(r, 0)).ToArray(); }
