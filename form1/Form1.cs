@@ -182,11 +182,11 @@ namespace ExcelMerge {
 							if (Regex.IsMatch(fileNameInFolder[i], "\\.xlsx$", RegexOptions.IgnoreCase)) {
 								// The stream can be closed right after the constructor, because
 								// the constructor reads the whole workbook into memory.
-								using (FileStream fileStream = File.Open(fileNameInFolder[i], FileMode.Open)) {
+								using (FileStream fileStream = File.Open(fileNameInFolder[i], FileMode.Open, FileAccess.Read)) {
 									workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 								}
 							} else {
-								using (FileStream fileStream2 = File.Open(fileNameInFolder[i], FileMode.Open)) {
+								using (FileStream fileStream2 = File.Open(fileNameInFolder[i], FileMode.Open, FileAccess.Read)) {
 									workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream2);
 								}
 							}
@@ -286,9 +286,9 @@ namespace ExcelMerge {
 					} else {
 						text = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
 					}
-					FileStream fileStream3 = new FileStream(text, FileMode.Create);
-					workbook2.Write(fileStream3);
-					fileStream3.Close();
+					using (FileStream fileStream3 = new FileStream(text, FileMode.Create)) {
+						workbook2.Write(fileStream3);
+					}
 					MessageBox.Show("成功合并到：" + text);
 				} catch {
 					MessageBox.Show("兼容模式合并失败，请尝试用一般合并！");
@@ -426,13 +426,13 @@ namespace ExcelMerge {
 						Dictionary<string, NPOI.SS.UserModel.ICellStyle> dateStyles = new Dictionary<string, NPOI.SS.UserModel.ICellStyle>();
 						if (Regex.IsMatch(text, "\\.xlsx$", RegexOptions.IgnoreCase)) {
 							workbook2 = new NPOI.XSSF.UserModel.XSSFWorkbook();
-							using (FileStream fileStream = File.Open(text, FileMode.Open)) {
+							using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read)) {
 								workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 							}
 							text2 = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
 						} else if (Regex.IsMatch(text, "\\.xls$", RegexOptions.IgnoreCase)) {
 							workbook2 = new NPOI.HSSF.UserModel.HSSFWorkbook();
-							using (FileStream fileStream2 = File.Open(text, FileMode.Open)) {
+							using (FileStream fileStream2 = File.Open(text, FileMode.Open, FileAccess.Read)) {
 								workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream2);
 							}
 						}
@@ -577,12 +577,12 @@ namespace ExcelMerge {
 					if (Regex.IsMatch(text, "\\.xlsx$", RegexOptions.IgnoreCase)) {
 						flag = true;
 						new NPOI.XSSF.UserModel.XSSFWorkbook();
-						using (FileStream fileStream = File.Open(text, FileMode.Open)) {
+						using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read)) {
 							workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 						}
 					} else if (Regex.IsMatch(text, "\\.xls$", RegexOptions.IgnoreCase)) {
 						new NPOI.HSSF.UserModel.HSSFWorkbook();
-						using (FileStream fileStream2 = File.Open(text, FileMode.Open)) {
+						using (FileStream fileStream2 = File.Open(text, FileMode.Open, FileAccess.Read)) {
 							workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream2);
 						}
 					}
@@ -592,11 +592,11 @@ namespace ExcelMerge {
 							// The workbook is read from disk again on every pass because the
 							// removals below change the loaded copy. Each output must start from
 							// the full set of sheets.
-							using (FileStream fileStream3 = File.Open(text, FileMode.Open)) {
+							using (FileStream fileStream3 = File.Open(text, FileMode.Open, FileAccess.Read)) {
 								workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream3);
 							}
 						} else {
-							using (FileStream fileStream4 = File.Open(text, FileMode.Open)) {
+							using (FileStream fileStream4 = File.Open(text, FileMode.Open, FileAccess.Read)) {
 								workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream4);
 							}
 						}
