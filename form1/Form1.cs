@@ -271,6 +271,8 @@ namespace ExcelMerge {
 											} else if (cellType != NPOI.SS.UserModel.CellType.Blank) {
 												if (cellType == NPOI.SS.UserModel.CellType.Error) {
 													iRow2.CreateCell(l).SetCellErrorValue(iCell.ErrorCellValue);
+												} else if (cellType == NPOI.SS.UserModel.CellType.Boolean) {
+													cell.SetCellValue(iCell.BooleanCellValue);
 												}
 											}
 										}
@@ -491,6 +493,8 @@ namespace ExcelMerge {
 									} else if (cellType != NPOI.SS.UserModel.CellType.Blank) {
 										if (cellType == NPOI.SS.UserModel.CellType.Error) {
 											iRow2.CreateCell(k).SetCellErrorValue(iCell.ErrorCellValue);
+										} else if (cellType == NPOI.SS.UserModel.CellType.Boolean) {
+											cell.SetCellValue(iCell.BooleanCellValue);
 										}
 									}
 								}

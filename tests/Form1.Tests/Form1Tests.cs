@@ -34,6 +34,7 @@ public class Form1Tests : IDisposable {
 			CheckData(w.GetSheet("Data"), 0, "apple");
 			CheckData(w.GetSheet(sheets.Split(',')[sheets.Split(',').Length - 2]), 0, "plum");
 			Assert.Equal(new object[] { "x", null, null, "y" }, ColumnA(w.GetSheet("Notes")));
+			Assert.Equal(true, w.GetSheet("Notes").Value(0, 2));
 		}
 	}
 
@@ -84,6 +85,7 @@ public class Form1Tests : IDisposable {
 			CheckData(s, 0, "apple");
 			Assert.Equal(new object[] { "Name", "apple", "pear", null, "x", null, null, "y" }, ColumnA(s));
 			Assert.Equal(3.0, s.Value(7, 1));
+			Assert.Equal(true, s.Value(4, 2));
 		}
 	}
 

@@ -78,6 +78,7 @@ static class Ui {
 		if (x == null || x.CellType == CellType.Blank) return null;
 		if (x.CellType == CellType.Formula) return "=" + x.CellFormula;
 		if (x.CellType == CellType.Numeric) return x.NumericCellValue;
+		if (x.CellType == CellType.Boolean) return x.BooleanCellValue;
 		return x.StringCellValue;
 	}
 
@@ -117,7 +118,7 @@ static class Data {
 		} else {
 			w.CreateSheet("Empty");
 			ISheet n = w.CreateSheet("Notes");
-			Row(n, 0, "x", 1.0);
+			Row(n, 0, "x", 1.0, true);
 			Row(n, 2, "", 2.0);   // row 1 is missing, row 2 has an empty first cell
 			Row(n, 3, "y", 3.0);
 		}
@@ -131,6 +132,7 @@ static class Data {
 			ICell cell = row.CreateCell(c);
 			if (v[c] is double) cell.SetCellValue((double)v[c]);
 			else if (v[c] is DateTime) cell.SetCellValue((DateTime)v[c]);
+			else if (v[c] is bool) cell.SetCellValue((bool)v[c]);
 			else if (((string)v[c]).Contains("*")) cell.SetCellFormula((string)v[c]);
 			else cell.SetCellValue((string)v[c]);
 		}
