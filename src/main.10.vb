@@ -67,7 +67,7 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            If zdhbtext1.Text <> "" Then
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)
@@ -174,7 +174,7 @@ Partial Public Class main
             If stophbbz Then Exit For
             iexc = iexc - i
             ' iexc is never decreased; the loop ends through the Exit While checks, and an empty
-            ' sheet found below stops this workbook's remaining sheets too.
+            ' sheet found below is skipped like a sheet the choice leaves out.
             While iexc > 0
 
                 v = v + 1
@@ -223,7 +223,7 @@ Partial Public Class main
 
                 icolspage = 0 : iCols = 0 : icolsupward = 0
                 ra = sr.Cells.Find("*", , , , , Excel.XlSearchDirection.xlNext)
-                If IsNothing(ra) Then Exit While
+                If IsNothing(ra) Then Continue While
                 bglines = sr.UsedRange.Rows.Count
                 ' Searching backwards from the start wraps to the last filled cell, so this row
                 ' number ignores trailing rows that are only formatted, which the UsedRange count

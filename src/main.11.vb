@@ -59,8 +59,8 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            ' A non-empty zdhbtext1 wins even when zdhb2 is the checked option.
-            If zdhbtext1.Text <> "" Then
+            ' The box of the checked option gives the list.
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)
@@ -235,10 +235,9 @@ Partial Public Class main
                 n2 = 0
                 Dim ran As Excel.Range
                 ran = cursheet.Cells.Find("*")
-                ' An empty sheet ends the sheet loop for this file, so its later sheets are not
-                ' merged.
+                ' An empty sheet is skipped; the file's later sheets are still merged.
                 If IsNothing(ran) Then
-                    Exit While
+                    Continue While
                 End If
                 a = cursheet.UsedRange.Rows.Count
                 a = cursheet.UsedRange.Find("*", , , , , Excel.XlSearchDirection.xlPrevious).Row

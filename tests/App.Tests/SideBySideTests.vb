@@ -30,7 +30,8 @@ Public Class SideBySideTests
 
     Private Shared ReadOnly Report As Object()() = {R("文件名", "合并结果"), R("p.xlsx", "成功"), R("q.xls", "成功"), R("r.csv", "成功")}
 
-    ' Each used block goes to the right of the last used column, from row 1; 甲 gives 10 rows; the empty sheet ends q's sheets (丁 is left out).
+    ' Each used block goes to the right of the last used column, from row 1; 甲 gives 10 rows; the empty sheet is skipped
+    ' and q's later sheet 丁 is merged.
     <Fact>
     Public Sub Mode7SheetsSideBySide()
         Using f As main = Form(), d As New Dialogs()
@@ -40,14 +41,15 @@ Public Class SideBySideTests
         End Using
         Dim rows = Out("合并后的excel文件.xlsx")
         Assert.Equal(10, rows.Count)
-        Assert.Equal(R("姓名", "年龄", "城市", "城市", "姓名", "电话", "年龄", "姓名", "邮箱", "电话", "姓名"), rows(0))
-        Assert.Equal(R("p1", 21.0, "c1", "北京", "q1", 111.0, 31.0, "s1", "s1@x", 333.0, "t1"), rows(1))
+        Assert.Equal(R("姓名", "年龄", "城市", "城市", "姓名", "电话", "年龄", "姓名", "邮箱", "姓名", "电话", "姓名"), rows(0))
+        Assert.Equal(R("p1", 21.0, "c1", "北京", "q1", 111.0, 31.0, "s1", "s1@x", "never", 333.0, "t1"), rows(1))
         Assert.Equal(R("p2", 22.0, "c2", "上海", "q2", 222.0, 32.0, "s2", "s2@x"), rows(2))
         Assert.Equal(R("p9", 29.0, "c9"), rows(9))
         Assert.Equal(Report, Out("合并结果报告.xlsx"))
     End Sub
 
-    ' The first sheet whole (10 rows), then each column under its header or under a new one at the right, below the rows there.
+    ' The first sheet whole (10 rows), then each column under its header or under a new one at the right, below the rows there;
+    ' the empty sheet is skipped and 丁 after it merged.
     <Fact>
     Public Sub Mode8ColumnsByHeader()
         Using f As main = Form(), d As New Dialogs()
@@ -56,11 +58,11 @@ Public Class SideBySideTests
             Assert.Equal("软件未注册只能合并每个Excel文件的前 10行，要想完整合并数据请注册正式版。", d.Messages.Last())
         End Using
         Dim rows = Out("合并后的excel文件.xlsx")
-        Assert.Equal(15, rows.Count)
+        Assert.Equal(16, rows.Count)
         Assert.Equal(R("姓名", "年龄", "城市", "电话", "邮箱"), rows(0))
         Assert.Equal(R("p9", 29.0, "c9"), rows(9))
         Assert.Equal({R("q1", Nothing, "北京", 111.0), R("q2", Nothing, "上海", 222.0), R("s1", 31.0, Nothing, Nothing, "s1@x"),
-                      R("s2", 32.0, Nothing, Nothing, "s2@x"), R("t1", Nothing, Nothing, 333.0)}, rows.Skip(10))
+                      R("s2", 32.0, Nothing, Nothing, "s2@x"), R("never"), R("t1", Nothing, Nothing, 333.0)}, rows.Skip(10))
         Assert.Equal(Report, Out("合并结果报告.xlsx"))
     End Sub
 
@@ -79,5 +81,19 @@ Public Class SideBySideTests
             f.znlhb()
         End Using
         Assert.Equal({R("NAME", "值", "值", "值2", "只有表头"), R("a", 1.0, 2.0, 9.0), R("b", Nothing, 3.0)}, Out("合并后的excel文件.xlsx"))
+    End Sub
+
+    ' Sheets chosen by name while the number box still holds earlier text: the names choose (only p's 乙).
+    <Fact>
+    Public Sub SheetNamesWithNumberBoxText()
+        For Each mode In {"jdlhb", "znlhb"}
+            Using f As main = Form(), d As New Dialogs()
+                f.zdhb2.Checked = True
+                f.zdhbtext1.Text = "1"
+                f.zdhbtext2.Text = "乙"
+                If mode = "jdlhb" Then f.jdlhb() Else f.znlhb()
+            End Using
+            Assert.Equal({R("城市", "姓名", "电话"), R("北京", "q1", 111.0), R("上海", "q2", 222.0)}, Out("合并后的excel文件.xlsx"))
+        Next
     End Sub
 End Class
