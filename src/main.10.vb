@@ -80,6 +80,9 @@ Partial Public Class main
             Exit Sub
         End If
         bgfn = LTrim(RTrim(hbfilename.Text))
+        ' Until the Resume Next below, any error, including a file that will not open, ends at
+        ' errhandle0.
+        On Error GoTo errhandle0
         '判断设置文件保存目录，不存在则新建文件夹
         If LTrim(RTrim(hbsavedir.Text)) = "c:\exceldata" Then
             If Not Directory.Exists("c:\exceldata") Then
@@ -94,9 +97,6 @@ Partial Public Class main
         End If
 
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
-        ' Until the Resume Next below, any error, including a file that will not open, ends at
-        ' errhandle0.
-        On Error GoTo errhandle0
         Dim ii16384 As Long
         Dim refavalue As System.Guid
         Dim xlscns As Integer
@@ -267,13 +267,15 @@ Partial Public Class main
             nbname.Close()
         Next
 
-' Reached on the stop flag or the column limit; the current source workbook is closed only for the
-' stop flag.
+' Reached on the stop flag or the column limit; the current source workbook is closed here only for
+' the stop flag (it may be closed already), and a failed save ends at ll22.
 DDD:
+        On Error Resume Next
         If stophbbz Then
             nbname.Application.CutCopyMode = False
             nbname.Close()
         End If
+        On Error GoTo ll22
 
         ns0.Cells.EntireColumn.AutoFit()
         ns.SaveAs(fl)
@@ -299,6 +301,8 @@ DDD:
                 Shell(Application.StartupPath & "\autoshutdowncomputer" & ".exe", AppWinStyle.NormalFocus)
                 kshbbtgroupenable()
             Else
+                nb.Close()
+                xls.Quit()
                 kshbbtgroupenable()
             End If
         End If
@@ -310,6 +314,7 @@ ll22:
         Exit Sub
 errhandle0:
         MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If xls IsNot Nothing Then xls.Quit()
         kshbbtgroupenable()
         Exit Sub
 ll23:

@@ -72,6 +72,9 @@ Partial Public Class main
             Exit Sub
         End If
         Dim newName As String = LTrim(RTrim(hbfilename.Text))
+        ' Until the On Error Resume Next in the sheet loop, any error jumps to ErrHandle. After
+        ' that, errors are skipped and the merge goes on.
+        On Error GoTo ErrHandle
         ' For the default folder, an earlier output file with the fixed name is deleted first.
         If LTrim(RTrim(hbsavedir.Text)) = "c:\exceldata" Then
             If System.IO.Directory.Exists("c:\exceldata") = False Then
@@ -85,9 +88,6 @@ Partial Public Class main
             System.IO.Directory.CreateDirectory(hbsavedir.Text)
         End If
         MsgBox("合并过程中请不要启动Excel程序！", vbInformation, "Excel合并精灵")
-        ' Until the On Error Resume Next in the sheet loop, any error jumps to ErrHandle. After
-        ' that, errors are skipped and the merge goes on.
-        On Error GoTo ErrHandle
         Dim j As Integer
         Dim FName As String
         Dim excelxlUp As Long
@@ -314,10 +314,13 @@ Partial Public Class main
             End While
             caozuobook.Close()
         Next
+        ' The stopped file's workbook may be closed already; a failed save ends at ErrHandle.
+        On Error Resume Next
         If stophbbz = True Then
             caozuobook.Application.CutCopyMode = False
             Call caozuobook.Close()
         End If
+        On Error GoTo ErrHandle
         ressheet.Cells.EntireColumn.AutoFit()
         objsheet1.SaveAs(hbfilepath)
         resbook.SaveAs(hbsaveoldstr & "合并结果报告")
@@ -346,11 +349,14 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
+            Call objExcelbook.Close()
+            objExcelApp.Quit()
             kshbbtgroupenable()
             Exit Sub
         End If
 ErrHandle:
         MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If objExcelApp IsNot Nothing Then objExcelApp.Quit()
         kshbbtgroupenable()
         Exit Sub
     End Sub

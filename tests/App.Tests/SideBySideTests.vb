@@ -31,14 +31,17 @@ Public Class SideBySideTests
     Private Shared ReadOnly Report As Object()() = {R("文件名", "合并结果"), R("p.xlsx", "成功"), R("q.xls", "成功"), R("r.csv", "成功")}
 
     ' Each used block goes to the right of the last used column, from row 1; 甲 gives 10 rows; the empty sheet is skipped
-    ' and q's later sheet 丁 is merged.
+    ' and q's later sheet 丁 is merged; with neither after-merge action the hidden Excel is quit.
     <Fact>
     Public Sub Mode7SheetsSideBySide()
+        Dim before = Microsoft.Office.Interop.Excel.Application.Running
         Using f As main = Form(), d As New Dialogs()
             f.jdlhbradio.Checked = True
+            f.hbwcopen.Checked = False
             f.jdlhb()
             Assert.Equal("软件未注册只能合并每个Excel文件的前 10行，要想完整合并数据请注册正式版。", d.Messages.Last())
         End Using
+        Assert.Equal(before, Microsoft.Office.Interop.Excel.Application.Running)
         Dim rows = Out("合并后的excel文件.xlsx")
         Assert.Equal(10, rows.Count)
         Assert.Equal(R("姓名", "年龄", "城市", "城市", "姓名", "电话", "年龄", "姓名", "邮箱", "姓名", "电话", "姓名"), rows(0))
@@ -49,14 +52,17 @@ Public Class SideBySideTests
     End Sub
 
     ' The first sheet whole (10 rows), then each column under its header or under a new one at the right, below the rows there;
-    ' the empty sheet is skipped and 丁 after it merged.
+    ' the empty sheet is skipped and 丁 after it merged; with neither after-merge action the hidden Excel is quit.
     <Fact>
     Public Sub Mode8ColumnsByHeader()
+        Dim before = Microsoft.Office.Interop.Excel.Application.Running
         Using f As main = Form(), d As New Dialogs()
             f.znlhbradio.Checked = True
+            f.hbwcopen.Checked = False
             f.znlhb()
             Assert.Equal("软件未注册只能合并每个Excel文件的前 10行，要想完整合并数据请注册正式版。", d.Messages.Last())
         End Using
+        Assert.Equal(before, Microsoft.Office.Interop.Excel.Application.Running)
         Dim rows = Out("合并后的excel文件.xlsx")
         Assert.Equal(16, rows.Count)
         Assert.Equal(R("姓名", "年龄", "城市", "电话", "邮箱"), rows(0))
@@ -94,6 +100,20 @@ Public Class SideBySideTests
                 If mode = "jdlhb" Then f.jdlhb() Else f.znlhb()
             End Using
             Assert.Equal({R("城市", "姓名", "电话"), R("北京", "q1", 111.0), R("上海", "q2", 222.0)}, Out("合并后的excel文件.xlsx"))
+        Next
+    End Sub
+
+    ' Saving fails (the output name is a folder): the failure is shown, not success.
+    <Fact>
+    Public Sub SaveFails()
+        Directory.CreateDirectory(Path.Combine(outDir, "out.xlsx"))
+        For Each mode In {"jdlhb", "znlhb"}
+            Using f As main = Form(), d As New Dialogs()
+                f.hbfilename.Text = "out.xlsx"
+                If mode = "jdlhb" Then f.jdlhb() Else f.znlhb()
+                Assert.Equal(If(mode = "jdlhb", "文件保存遇到未知错误，请手动保存！", "本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！"), d.Messages.Last())
+                Assert.NotEqual("合并成功完成！", f.jdlabel.Text)
+            End Using
         Next
     End Sub
 End Class
