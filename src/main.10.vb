@@ -233,8 +233,8 @@ Partial Public Class main
                 If icolsupward <= 0 Then Exit While
                 ' From here on errors are skipped silently instead of jumping to errhandle0.
                 On Error Resume Next
-                iCols = sr.UsedRange.Columns.Count
-                icolsleast = ns.UsedRange.Columns.Count
+                iCols = sr.UsedRange.Column + sr.UsedRange.Columns.Count - 1
+                icolsleast = ns.UsedRange.Column + ns.UsedRange.Columns.Count - 1
                 ' Unregistered runs copy at most icolsprefectperpage rows; a 250-row sheet gives
                 ' rows 1 to 10.
                 If zcjcbool = False Then
@@ -247,12 +247,13 @@ Partial Public Class main
                 ' 256-column limit, the merge stops here.
                 If icolsleast + iCols > ii16384 Then
                     MsgBox("超过了Excel的最大列限制，合并终止！", MsgBoxStyle.Information, "Excel合并精灵")
+                    nbname.Close()
                     GoTo DDD
                 End If
 
                 ' An empty sheet reports one used column, so for the first file the paste starts
                 ' in column A instead of B.
-                If ii = 0 And icolsleast = 1 Then
+                If ii = 0 And icolsleast = 1 And IsNothing(ns.Cells.Find("*")) Then
                     icolsleast = 0
                 End If
 

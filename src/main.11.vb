@@ -246,7 +246,7 @@ Partial Public Class main
                     Exit While
                 End If
                 On Error Resume Next
-                n3 = cursheet.UsedRange.Columns.Count
+                n3 = cursheet.UsedRange.Column + cursheet.UsedRange.Columns.Count - 1
                 n6 = objsheet1.UsedRange.Columns.Count
                 ' For unregistered copies n2 is capped at hbcfbz rows.
                 If zcjcbool = False Then
@@ -258,11 +258,12 @@ Partial Public Class main
                 ' whole merge stops.
                 If n6 + n3 > excelxlUp Then
                     MsgBox("超过了Excel的最大列限制，合并终止！", vbInformation, "Excel合并精灵")
+                    caozuobook.Close()
                     Exit For
                 End If
                 ' For the first file into a blank target, the block is copied as is, header row
                 ' included.
-                If j = 0 And n6 = 1 Then
+                If j = 0 And n6 = 1 And IsNothing(objsheet1.Cells.Find("*")) Then
                     cursheet.Range(cursheet.Cells(1, 1), cursheet.Cells(n2, n3)).Copy()
                     objsheet1.Paste(objsheet1.Range(objsheet1.Cells(1, 1), objsheet1.Cells(n2, n3)))
                 Else

@@ -103,6 +103,19 @@ Public Class SideBySideTests
         Next
     End Sub
 
+    ' A sheet whose data begins in column B is copied up to its last column, and the next sheet goes to its right.
+    <Fact>
+    Public Sub Mode7DataNotInColumnA()
+        Books.Make(Path.Combine(dir, "b.xlsx"), ("b", {R(Nothing, "x", "y", "z"), R(Nothing, 1, 2, 3)}))
+        Books.Make(Path.Combine(dir, "c.xlsx"), ("c", {R("w"), R(4)}))
+        Using f As main = Window.Open(), d As New Dialogs()
+            f.filelistbox.Items.AddRange({dir & "\b.xlsx", dir & "\c.xlsx"})
+            f.hbsavedir.Text = outDir
+            f.jdlhb()
+        End Using
+        Assert.Equal({R(Nothing, "x", "y", "z", "w"), R(Nothing, 1.0, 2.0, 3.0, 4.0)}, Out("合并后的excel文件.xlsx"))
+    End Sub
+
     ' Saving fails (the output name is a folder): the failure is shown, not success.
     <Fact>
     Public Sub SaveFails()
