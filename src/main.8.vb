@@ -102,7 +102,7 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            If zdhbtext1.Text <> "" Then
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)

@@ -84,9 +84,9 @@ Partial Public Class main
             End If
 
 
-            ' Builds the search text from the sheet-number box when it has text, otherwise from
-            ' the name box.
-            If zdhbtext1.Text <> "" Then
+            ' Builds the search text from the sheet-number box when sheets are chosen by number,
+            ' otherwise from the name box.
+            If zdhb1.Checked Then
                 zdhbtextstr = constr(zdhbtext1.Text)
 
             Else
