@@ -7,7 +7,7 @@ Partial Public Class main
     ''' <summary>
     ''' Adds the chosen cell range of every selected sheet, across all listed workbooks, into the
     ''' first selected sheet of the first workbook, then saves that workbook under the new name.
-    ''' HbWB holds the totals; WcWB is whichever later workbook is being read.
+    ''' HbWB holds the totals; WcWB is whichever workbook is being read.
     ''' </summary>
     Sub dygszljhb()
         Dim hardwaresn As String  '第一个串硬件序列号
@@ -175,6 +175,8 @@ Partial Public Class main
         For j = 0 To filelistbox.Items.Count - 1
 
             e = filelistbox.Items(j)   '要汇总的EXCEL文件名
+            ' A file without a sheet to merge is closed before the next one opens in its place.
+            If BaseFlag = False And j > 0 Then HbWB.Close()
 
             If yespassradio.Checked = False Then    '判断用户所选文件是否有密码,如果没有密码则执行
                 If (BaseFlag = False) Then '判断汇总文件是否已打开
@@ -191,6 +193,8 @@ Partial Public Class main
                     WcWB = ExcelApp.Workbooks.Open(e, , 1, , password:=passwordtext.Text) '应用程序打开当前要汇总的xls文件
                 End If
             End If
+            ' WcWB always names the file being read, so a base found in a later file is read on from it too.
+            If BaseFlag = False Then WcWB = HbWB
 
             ExcelApp.Visible = False '隐藏excel应用窗口
 
@@ -390,16 +394,16 @@ loopendsheet:
             End While
 
             '汇总完成后，关闭当前被汇总的excel文件
-30:         If j > 0 Then
-                ' During the first file, sheets come from HbWB, which must stay open until it is
-                ' saved. Only later workbooks are closed.
+30:         If WcWB IsNot HbWB Then
+                ' The file that holds the base sheet is HbWB, which must stay open until it is
+                ' saved. Only the other workbooks are closed.
                 WcWB.Close()
             End If
 
         Next
 
 hbstopend:
-        If stophbbz = True AndAlso WcWB IsNot Nothing Then
+        If stophbbz = True AndAlso WcWB IsNot HbWB Then
             WcWB.Close()
         End If
         '保存完成汇总后的文件

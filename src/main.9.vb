@@ -183,9 +183,11 @@ Partial Public Class main
         ' each cell.
         For j As Integer = 0 To filelistbox.Items.Count - 1
             fname = filelistbox.Items(j)
+            ' A file without a sheet to merge is closed before the next one opens in its place.
+            If findmysheet = False And j > 0 Then mworkbooka.Close()
             '如果不是带密码打开的
             If yespassradio.Checked = False Then
-                ' The first workbook is kept in mworkbooka until a target sheet is found. After
+                ' Each workbook opens into mworkbooka until a target sheet is found. After
                 ' that, every file opens into m_Workbooks and is closed at the end of its pass.
                 If findmysheet = False Then
                     mworkbooka = XLApp.Workbooks.Open(fname)
@@ -199,6 +201,8 @@ Partial Public Class main
                     m_Workbooks = XLApp.Workbooks.Open(fname, , 1, , passwordtext.Text)
                 End If
             End If
+            ' m_Workbooks always names the file being read, so a target found in a later file is read on from it too.
+            If findmysheet = False Then m_Workbooks = mworkbooka
 
             XLApp.Visible = False
             filelistbox.SelectedIndex = j
@@ -420,9 +424,9 @@ continueDo:
 
             End While
 continueDo2:
-            ' Only later workbooks are closed. The first one stays open because it holds the
-            ' target sheet and is saved at the end.
-            If j > 0 Then
+            ' Only the other workbooks are closed. The one that holds the target sheet stays open
+            ' and is saved at the end.
+            If m_Workbooks IsNot mworkbooka Then
                 m_Workbooks.Close()
             End If
 
@@ -430,7 +434,7 @@ continueDo2:
 
 ' A stop request lands here, so the partly merged result is still saved.
 h1111:
-        If stophbbz Then
+        If stophbbz And m_Workbooks IsNot mworkbooka Then
             m_Workbooks.Close()
         End If
         mworkbooka.SaveAs(savehbfilename2)

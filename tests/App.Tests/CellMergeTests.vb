@@ -61,6 +61,62 @@ Public Class CellMergeTests
         Check({New Object() {"编号", "名称", "数量", "金额"}, New Object() {"K1", "甲丙戊", 345.0, 2.51}, New Object() {"K2", "乙丁己", 21.0, "1.5x3"}}, res.Rows)
     End Sub
 
+    ' Sheets chosen by name while the number box still holds "1" from an earlier run; the first file has no sheet of that
+    ' name, so the second file's 数据 becomes the base (its other sheet left out) and the third's is added or joined into it.
+    <Fact>
+    Public Sub NamedSheetFirstFoundInTheSecondFile()
+        Dim dir = Books.NewFolder(), out = Books.NewFolder(), h = New Object() {"名称", "数量"}
+        Dim a = Path.Combine(dir, "a.xlsx"), b = Path.Combine(dir, "b.xlsx"), c = Path.Combine(dir, "c.xlsx")
+        Books.Make(a, ("Sheet1", {h, New Object() {"子", 100.0}}))
+        Books.Make(b, ("数据", {h, New Object() {"甲", 1.0}, New Object() {"乙", 2.0}}), ("其他", {h, New Object() {"丑", 200.0}}))
+        Books.Make(c, ("数据", {h, New Object() {"丙", 10.0}, New Object() {"丁", 20.0}}))
+        Using f As main = Window.Open(), d As New Dialogs()
+            f.filelistbox.Items.AddRange({a, b, c})
+            f.zdhb2.Checked = True
+            f.zdhbtext1.Text = "1"
+            f.zdhbtext2.Text = "数据"
+            f.Combo3.SelectedIndex = 0
+            f.Combo4.SelectedIndex = 1
+            f.dygszsjstartrow.Text = "2"
+            f.dygszsjendrow.Text = "3"
+            f.hbsavedir.Text = out
+            f.hbfilename.Text = "结果"
+            f.dygszljradio.Checked = True
+            f.dygszljhb()
+            Check({h, New Object() {"甲", 11.0}, New Object() {"乙", 22.0}}, Books.Rows(Path.Combine(out, "结果.xlsx")))
+            f.dygsjljradio.Checked = True
+            f.dygsjljhb()
+            Check({h, New Object() {"甲丙", 110.0}, New Object() {"乙丁", 220.0}}, Books.Rows(Path.Combine(out, "结果.xlsx")))
+            Assert.Equal({"合并过程中请不要启动Excel程序！", Trial, "合并过程中请不要启动Excel程序！", Trial}, d.Messages.ToArray())
+        End Using
+    End Sub
+
+    ' 停止 pressed while the run's first box is up: the first file, nothing merged into it yet, is still saved.
+    <Fact>
+    Public Sub StopBeforeTheSecondFileSavesTheFirst()
+        Dim files = Inputs(), out = Books.NewFolder()
+        Using f As main = Window.Open(), d As New Dialogs()
+            f.filelistbox.Items.AddRange(files)
+            f.allhb.Checked = True
+            f.Combo3.SelectedIndex = 2
+            f.Combo4.SelectedIndex = 3
+            f.dygszsjstartrow.Text = "2"
+            f.dygszsjendrow.Text = "3"
+            f.hbsavedir.Text = out
+            f.hbfilename.Text = "结果"
+            d.WhileUp = Sub() Window.Handle(f, "stophb_Click_1")
+            f.dygsjljradio.Checked = True
+            f.dygsjljhb()
+            Assert.Equal(Books.Rows(files(0)), Books.Rows(Path.Combine(out, "结果.xlsx")))
+            File.Delete(Path.Combine(out, "结果.xlsx"))
+            d.WhileUp = Sub() Window.Handle(f, "stophb_Click_1")
+            f.dygszljradio.Checked = True
+            f.dygszljhb()
+            Assert.Equal(Books.Rows(files(0)), Books.Rows(Path.Combine(out, "结果.xlsx")))
+            Assert.Equal("汇总成功完成！", f.jdlabel.Text)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub KeyRowsAddedFoundOrAppended()
         Dim res = Run(Function(f) f.gjzdygsz, Sub(f) f.gjzflszljhb(), 2, 3)
