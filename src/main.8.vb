@@ -133,6 +133,9 @@ Partial Public Class main
 
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
 
+        ' Any error from here on, such as a file that will not open or a row box that is not a
+        ' number, ends at errhandle0.
+        On Error GoTo errhandle0
         ExcelApp = New Excel.Application '新建一个应用程序实例
 
         '保证安装的路径以\结尾
@@ -428,6 +431,11 @@ hbstopend:
         End If
         ExcelApp.Quit()
 
+        kshbbtgroupenable()
+        Exit Sub
+errhandle0:
+        MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If ExcelApp IsNot Nothing Then ExcelApp.Quit()
         kshbbtgroupenable()
     End Sub
 

@@ -126,6 +126,9 @@ Partial Public Class main
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
         Dim XLApp As Microsoft.Office.Interop.Excel.Application
 
+        ' Any error from here on, such as a file that will not open or a row box that is not a
+        ' number, ends at errhandle0.
+        On Error GoTo errhandle0
         XLApp = New Microsoft.Office.Interop.Excel.Application
         Dim m_Workbooks, mworkbooka As Workbook
         Dim m_worksheets, mysheet As Worksheet
@@ -461,6 +464,11 @@ h1111:
         End If
 
         XLApp.Quit()
+        kshbbtgroupenable()
+        Exit Sub
+errhandle0:
+        MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If XLApp IsNot Nothing Then XLApp.Quit()
         kshbbtgroupenable()
 
     End Sub
