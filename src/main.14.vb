@@ -180,7 +180,7 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            If zdhbtext1.Text <> "" Then
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text) '创建判断条件字串
             Else
                 zdhbtextstr = constr(zdhbtext2.Text) '创建判断条件字串
@@ -302,14 +302,14 @@ Partial Public Class main
                     If sheetcount Mod 2 <> 0 Then
                         MysheetTemp = mybookall.Sheets(sheetcount) ' '设置工作表
                     Else
-                        Exit Do
+                        Continue Do
                     End If
                 End If
                 If oshb.Checked = True Then
                     If sheetcount Mod 2 = 0 Then
                         MysheetTemp = mybookall.Sheets(sheetcount) ' '设置工作表
                     Else
-                        Exit Do
+                        Continue Do
                     End If
                 End If
                 If zdhb1.Checked = True Then
@@ -319,14 +319,14 @@ Partial Public Class main
                     If InStr(1, zdhbtextstr, "@" & RTrim(LTrim(Str(sheetcount))) & "@") > 0 Then
                         MysheetTemp = mybookall.Sheets(sheetcount) ' '设置工作表
                     Else
-                        Exit Do
+                        Continue Do
                     End If
                 End If
                 If zdhb2.Checked = True Then
                     If InStr(1, zdhbtextstr, "@" & MysheetTemp.Name & "@") > 0 Then
                         MysheetTemp = mybookall.Sheets(sheetcount) ' '设置工作表
                     Else
-                        Exit Do
+                        Continue Do
                     End If
                 End If
                 If allhb.Checked = True Then
@@ -350,7 +350,7 @@ Partial Public Class main
                 ' A "*" search finds any non-empty cell; Nothing means the sheet is empty.
                 MyCell = MysheetTemp.Cells.Find(What:="*", After:=Type.Missing, LookAt:=Type.Missing, LookIn:=Type.Missing, SearchOrder:=Type.Missing, SearchDirection:=XlSearchDirection.xlNext, MatchCase:=Type.Missing, MatchByte:=Type.Missing, SearchFormat:=Type.Missing)
                 If IsNothing(MyCell) Then
-                    Exit Do
+                    Continue Do
                 End If
                 xNum = MysheetTemp.UsedRange.Rows.Count '行数                
                 ' Searching backwards from the start finds the last used cell; its row and column
@@ -524,12 +524,15 @@ Partial Public Class main
             kshbbtgroupenable()
             Return
         Else
+            Mybook.Close()
+            xlsap.Quit()
             kshbbtgroupenable()
             Return
         End If
 
 ErrHandler2:
         MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If xlsap IsNot Nothing Then xlsap.Quit()
         kshbbtgroupenable()
         Exit Sub
 

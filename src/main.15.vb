@@ -52,7 +52,7 @@ Partial Public Class main
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            If zdhbtext1.Text <> "" Then
+            If zdhb1.Checked = True Then
                 zdhbtextstr = constr(zdhbtext1.Text)
             Else
                 zdhbtextstr = constr(zdhbtext2.Text)
@@ -187,7 +187,7 @@ Partial Public Class main
                 Lrow = 0
                 With newwks
                     new667cell = .Cells.Find("*", , , , , Excel.XlSearchDirection.xlNext)
-                    If IsNothing(new667cell) Then Exit Do
+                    If IsNothing(new667cell) Then Continue Do
                     lrowcl = newwks.UsedRange.Rows.Count
                     ' The backward search from the range start wraps to the last non-empty cell,
                     ' whose row and column bound the copy.
@@ -310,11 +310,14 @@ aaa:
                 kshbbtgroupenable()
                 Exit Sub
             Else
+                newwkb.Close()
+                ex.Quit()
                 kshbbtgroupenable()
                 Exit Sub
             End If
         End If
 aaaa:   MsgBox("本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！", MsgBoxStyle.Critical, "Excel合并精灵")
+        If ex IsNot Nothing Then ex.Quit()
         kshbbtgroupenable()
         Exit Sub
 

@@ -168,4 +168,49 @@ Public Class CellMergeTests
             File.Delete(Path.Combine(dir, "区域.ini"))
         End Try
     End Sub
+
+    ' Modes 9 and 10 on a workbook of five sheets, the third empty: a sheet that the choice leaves out, or an empty one, is
+    ' skipped and the sheets after it are still merged; names are matched though the number box still holds text; with
+    ' neither open nor shut down when done, Excel is quit once the result is saved.
+    <Fact>
+    Public Sub KeySheetsSkippedOneByOne()
+        Dim book = Path.Combine(Books.NewFolder(), "五表.xlsx"), h = New Object() {"编号", "数量"}
+        Books.Make(book, ("甲", {h, New Object() {"A", 1.0}}), ("乙", {h, New Object() {"B", 2.0}}), ("丙", New Object()() {}),
+                   ("丁", {h, New Object() {"D", 4.0}}), ("戊", {h, New Object() {"E", 5.0}}))
+        Dim before = Microsoft.Office.Interop.Excel.Application.Running
+        Using f As main = Window.Open(), d As New Dialogs()
+            f.hbwcopen.Checked = False : f.hbwcshutdown.Checked = False
+            For Each routine As Action(Of main) In {Sub(g As main) g.gjzflszljhb(), Sub(g As main) g.gjzflsjljhb()}
+                f.allhb.Checked = True
+                Assert.Equal({"编号", "A", "B", "D", "E"}, Keys(f, routine, book))
+                f.jshb.Checked = True
+                Assert.Equal({"编号", "A", "E"}, Keys(f, routine, book))
+                f.oshb.Checked = True
+                Assert.Equal({"编号", "B", "D"}, Keys(f, routine, book))
+                f.zdhb1.Checked = True : f.zdhbtext1.Text = "2,4-5"
+                Assert.Equal({"编号", "B", "D", "E"}, Keys(f, routine, book))
+                f.zdhb2.Checked = True : f.zdhbtext2.Text = "乙,戊"
+                Assert.Equal({"编号", "B", "E"}, Keys(f, routine, book))
+            Next
+            Assert.Equal(before, Microsoft.Office.Interop.Excel.Application.Running)
+        End Using
+    End Sub
+
+    ' Lists the files and sets a key mode's columns (key A, column B merged), start row 2 and a new output folder; returns
+    ' the result's path.
+    Private Shared Function KeySet(f As main, ParamArray files() As String) As String
+        Dim out = Books.NewFolder()
+        f.filelistbox.Items.Clear()
+        f.filelistbox.Items.AddRange(files)
+        f.Combo1.SelectedIndex = 0 : f.Combo3.SelectedIndex = 1 : f.Combo4.SelectedIndex = 1
+        f.hbstartrow.Text = "2" : f.hbsavedir.Text = out : f.hbfilename.Text = "结果"
+        Return Path.Combine(out, "结果.xlsx")
+    End Function
+
+    ' Runs a key mode so set on the files; returns the result's column A.
+    Private Shared Function Keys(f As main, routine As Action(Of main), ParamArray files() As String) As String()
+        Dim result = KeySet(f, files)
+        routine(f)
+        Return Books.Rows(result).Select(Function(r) If(r.Length > 0, CStr(r(0)), Nothing)).ToArray()
+    End Function
 End Class
