@@ -187,6 +187,11 @@ Partial Public Class main
             End If
 
         End If
+        If Combo1.SelectedIndex < 0 Then
+            MsgBox("请选择分类关键字所在列！", MsgBoxStyle.Critical, "Excel合并精灵")
+            kshbbtgroupenable()
+            Exit Sub
+        End If
         If LTrim(RTrim(hbfilename.Text)) = "" Then
             MsgBox("请设置合并后的文件名！", MsgBoxStyle.Critical, "Excel合并精灵")
             kshbbtgroupenable()
@@ -194,6 +199,7 @@ Partial Public Class main
         End If
         excelFileName = LTrim(RTrim(hbfilename.Text))
 
+        On Error GoTo ErrHandler2
         ' Only the default folder gets its previous default output file deleted first.
         If LTrim(RTrim(hbsavedir.Text)) = "c:\exceldata" Then
             If System.IO.Directory.Exists("c:\exceldata") = False Then
@@ -208,7 +214,6 @@ Partial Public Class main
         End If
 
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
-        On Error GoTo ErrHandler2
         xlsap = New Excel.Application()
 
         Dim savedirstr As String
@@ -369,8 +374,8 @@ Partial Public Class main
                     Exit Do
                 End If
 
-                ' From here on, errors no longer jump to ErrHandler2; under Resume Next each
-                ' failing statement is skipped and the merge carries on.
+                ' From here until the save, errors no longer jump to ErrHandler2; under Resume Next
+                ' each failing statement is skipped and the merge carries on.
                 On Error Resume Next
                 shij = shij + 1
                 ' shij counts sheets across all files, so only the first sheet processed in the
@@ -485,6 +490,7 @@ Partial Public Class main
 
         Next
 
+        On Error Resume Next
         If stophbbz = True Then
             mybookall.Application.CutCopyMode = False
             mybookall.Close()
@@ -492,6 +498,7 @@ Partial Public Class main
 
 
         ' Worksheet.SaveAs saves the whole workbook that holds MysheetN.
+        On Error GoTo ErrHandler2
         MysheetN.SaveAs(saveFileName)
 
         '合并文件成功单选

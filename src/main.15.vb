@@ -58,12 +58,18 @@ Partial Public Class main
                 zdhbtextstr = constr(zdhbtext2.Text)
             End If
         End If
+        If Combo1.SelectedIndex < 0 Then
+            MsgBox("请选择分类关键字所在列！", MsgBoxStyle.Critical, "Excel合并精灵")
+            kshbbtgroupenable()
+            Exit Sub
+        End If
         If LTrim(RTrim(hbfilename.Text)) = "" Then
             MsgBox("请设置合并后的文件名！", MsgBoxStyle.Critical, "Excel合并精灵")
             kshbbtgroupenable()
             Exit Sub
         End If
         Dim savefilename As String = LTrim(RTrim(hbfilename.Text))
+        On Error GoTo aaaa
         If LTrim(RTrim(hbsavedir.Text)) = "c:\exceldata" Then
             If Not System.IO.Directory.Exists("c:\exceldata") Then
                 System.IO.Directory.CreateDirectory("c:\exceldata")
@@ -78,7 +84,6 @@ Partial Public Class main
         End If
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
 
-        On Error GoTo aaaa
         Dim lrowcl As Long, lccl As Long
         Dim mybook As Excel.Workbook, new667cell As Excel.Range, ex As New Excel.Application
         Dim jstzrid As Long, ZhID As Long, keycol As Long, startcol As Long, endcol As Long
@@ -198,8 +203,8 @@ Partial Public Class main
                     .Range(.Cells(1, 1), .Cells(lrowcl, lccl)).Copy()
                     .Range(.Cells(1, 1), .Cells(lrowcl, lccl)).PasteSpecial(Excel.XlPasteType.xlPasteValuesAndNumberFormats, Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone)
                     If Lrow > 0 Then
-                        ' From here to the end of the procedure, errors are skipped instead of
-                        ' jumping to aaaa.
+                        ' From here until the save, errors are skipped instead of jumping to
+                        ' aaaa.
                         On Error Resume Next
                         jstzrid = jstzrid + 1
                         ' jstzrid counts sheets with data across all workbooks and is never reset.
@@ -281,10 +286,12 @@ Partial Public Class main
             mybook.Close()
         Next
 aaa:
+        On Error Resume Next
         If stophbbz = True Then
             mybook.Application.CutCopyMode = False
             mybook.Close()
         End If
+        On Error GoTo aaaa
         newwks1.SaveAs(path1)
         If hbwcopen.Checked = True Then
             If ex.Workbooks.Count > 2 Then

@@ -196,6 +196,29 @@ Public Class CellMergeTests
         End Using
     End Sub
 
+    ' Modes 9 and 10: no key column chosen stops at its message; an empty save folder, and a result that can't be saved (a
+    ' folder has its name), end at the error message, not in a crash or a reported success, and Excel is quit.
+    <Fact>
+    Public Sub KeyMergeStopsAtNoKeyColumnEmptyFolderOrFailedSave()
+        Const Halt As String = "本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！"
+        Dim before = Microsoft.Office.Interop.Excel.Application.Running
+        Using f As main = Window.Open(), d As New Dialogs()
+            For Each routine As Action(Of main) In {Sub(g As main) g.gjzflszljhb(), Sub(g As main) g.gjzflsjljhb()}
+                d.Messages.Clear()
+                Dim result = KeySet(f, Inputs())
+                f.Combo1.SelectedIndex = -1
+                routine(f)
+                f.Combo1.SelectedIndex = 0 : f.hbsavedir.Text = ""
+                routine(f)
+                f.hbsavedir.Text = Path.GetDirectoryName(result)
+                Directory.CreateDirectory(result)
+                routine(f)
+                Assert.Equal({"请选择分类关键字所在列！", Halt, "合并过程中请不要启动Excel程序！", KeyTrial, Halt}, d.Messages.ToArray())
+            Next
+            Assert.Equal(before, Microsoft.Office.Interop.Excel.Application.Running)
+        End Using
+    End Sub
+
     ' Lists the files and sets a key mode's columns (key A, column B merged), start row 2 and a new output folder; returns
     ' the result's path.
     Private Shared Function KeySet(f As main, ParamArray files() As String) As String
