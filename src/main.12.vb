@@ -109,9 +109,9 @@ Partial Public Class main
         ' raises an error that goes to its1.
         num2 = xlsheet2.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, 2, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
         Dim kk, kk2 As Int64
-        ' kk is the column of that same last cell. It is used as the data width for every copy
-        ' below.
-        kk = xlsheet2.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, 2, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Column()
+        ' kk is the last column of the used range, so a last row with blank cells on its right
+        ' does not narrow it. It is used as the data width for every copy below.
+        kk = xlsheet2.UsedRange.Column + xlsheet2.UsedRange.Columns.Count - 1
         If Mid(fgsavedir.Text, Len(fgsavedir.Text), 1) = "\" Then
             filenameto = fgsavedir.Text
         Else
@@ -164,7 +164,7 @@ Partial Public Class main
                     xlsheetsave.Paste()
                     Dim hangshusave, liehaoshusave As Int64
                     hangshusave = xlsheetsave.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, 2, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
-                    liehaoshusave = xlsheetsave.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, 2, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Column()
+                    liehaoshusave = xlsheetsave.UsedRange.Column + xlsheetsave.UsedRange.Columns.Count - 1
                     ' For an unregistered copy the output is cut to 9 rows: the header plus the 8
                     ' data rows named in the earlier message.
                     If zcjcbool = False And hangshusave > 9 Then
