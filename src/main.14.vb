@@ -21,7 +21,7 @@ Partial Public Class main
             Exit Sub
         End If
         If fgfs1.Checked = True Then
-            If fgrow.Text = "" Then
+            If Val(fgrow.Text) < 1 Then
                 MsgBox("请设置分割行数！", MsgBoxStyle.Critical, "Excel合并精灵")
                 ksfgbt.Enabled = True
                 Exit Sub
