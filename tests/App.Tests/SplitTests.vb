@@ -83,6 +83,21 @@ Public Class SplitTests
     End Sub
 
     <Fact>
+    Public Sub ByKeyColumnKeepsTheColumnsTheLastRowLeavesBlank()
+        Dim out As String = Books.NewFolder(), file As String = Path.Combine(Books.NewFolder(), "数据.xls")
+        Books.Make(file, ("明细", {New Object() {"编号", "地区", "金额"}, New Object() {1.0, "北京", 10.0}, New Object() {2.0, "上海", 20.0}, New Object() {3.0, "北京"}}))
+        Using f As main = Window.Open(), d As New Dialogs()
+            f.fgfiletext.Text = file
+            f.fgsavedir.Text = out
+            f.fgfs2.Checked = True
+            f.fggjzl.SelectedIndex = 1
+            f.fgtorow()
+        End Using
+        Assert.Equal({New Object() {"编号", "地区", "金额"}, New Object() {1.0, "北京", 10.0}, New Object() {3.0, "北京"}}, Books.Rows(Path.Combine(out, "北京_分割.xlsx")))
+        Assert.Equal({New Object() {"编号", "地区", "金额"}, New Object() {2.0, "上海", 20.0}}, Books.Rows(Path.Combine(out, "上海_分割.xlsx")))
+    End Sub
+
+    <Fact>
     Public Sub BySheetOneFilePerSheetInTheSourceFormat()
         Dim out As String = Books.NewFolder()
         Using f As main = Window.Open(), d As New Dialogs()
@@ -125,6 +140,9 @@ Public Class SplitTests
             Window.Handle(f, "ksfgbt_Click")
             f.fgsavedir.Text = "\tmp\out"
             Window.Handle(f, "ksfgbt_Click")
+            ' A row count of 0 is taken as none set (it would never move on through the rows).
+            f.fgrow.Text = "0"
+            Window.Handle(f, "ksfgbt_Click")
             f.fgfs2.Checked = True
             Window.Handle(f, "ksfgbt_Click")
             Assert.Same(before, pubthread)
@@ -132,7 +150,7 @@ Public Class SplitTests
             ' fgtorow itself takes the 选择文件夹 label showing its prompt as no folder.
             f.selfolder.Text = "选择保存文件夹"
             f.fgtorow()
-            Assert.Equal({"请选择要分割的文件！", "请设置分割文件保存位置！", "请设置分割行数！", "请选择分割关键字列！", "请选择分割后的文件保存位置！"}, d.Messages)
+            Assert.Equal({"请选择要分割的文件！", "请设置分割文件保存位置！", "请设置分割行数！", "请设置分割行数！", "请选择分割关键字列！", "请选择分割后的文件保存位置！"}, d.Messages)
         End Using
     End Sub
 End Class
