@@ -56,6 +56,8 @@ Partial Public Class main
             zcjcbool = False
         End If
 
+        ' A stop pressed in an earlier run is cleared.
+        stophbbz = False
         If zdhb1.Checked = True Or zdhb2.Checked = True Then
             If LTrim(RTrim(zdhbtext1.Text)) = "" And zdhb1.Checked = True Then
                 MsgBox("没有自定义合并工作表序号！", MsgBoxStyle.Critical, "Excel合并精灵")

@@ -48,6 +48,8 @@ Partial Public Class main
             zcts.Text = "(未注册)"
             zcjcbool = False
         End If
+        ' A stop pressed in an earlier run is cleared.
+        stophbbz = False
         If zdhb1.Checked = True Or zdhb2.Checked = True Then
             If LTrim(RTrim(zdhbtext1.Text)) = "" And zdhb1.Checked = True Then
                 MsgBox("没有自定义合并工作表序号！", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Excel合并精灵")

@@ -171,7 +171,7 @@ Public Class CellMergeTests
 
     ' Modes 9 and 10 on a workbook of five sheets, the third empty: a sheet that the choice leaves out, or an empty one, is
     ' skipped and the sheets after it are still merged; names are matched though the number box still holds text; with
-    ' neither open nor shut down when done, Excel is quit once the result is saved.
+    ' neither open nor shut down when done, Excel is quit once the result is saved; 停止 pressed before does not stop a run.
     <Fact>
     Public Sub KeySheetsSkippedOneByOne()
         Dim book = Path.Combine(Books.NewFolder(), "五表.xlsx"), h = New Object() {"编号", "数量"}
@@ -181,6 +181,7 @@ Public Class CellMergeTests
         Using f As main = Window.Open(), d As New Dialogs()
             f.hbwcopen.Checked = False : f.hbwcshutdown.Checked = False
             For Each routine As Action(Of main) In {Sub(g As main) g.gjzflszljhb(), Sub(g As main) g.gjzflsjljhb()}
+                Window.Handle(f, "stophb_Click_1")
                 f.allhb.Checked = True
                 Assert.Equal({"编号", "A", "B", "D", "E"}, Keys(f, routine, book))
                 f.jshb.Checked = True

@@ -89,11 +89,13 @@ Public Class SideBySideTests
         Assert.Equal({R("NAME", "值", "值", "值2", "只有表头"), R("a", 1.0, 2.0, 9.0), R("b", Nothing, 3.0)}, Out("合并后的excel文件.xlsx"))
     End Sub
 
-    ' Sheets chosen by name while the number box still holds earlier text: the names choose (only p's 乙).
+    ' Sheets chosen by name while the number box still holds earlier text: the names choose (only p's 乙). 停止 pressed
+    ' before (in an earlier run) does not stop this one.
     <Fact>
     Public Sub SheetNamesWithNumberBoxText()
         For Each mode In {"jdlhb", "znlhb"}
             Using f As main = Form(), d As New Dialogs()
+                Window.Handle(f, "stophb_Click_1")
                 f.zdhb2.Checked = True
                 f.zdhbtext1.Text = "1"
                 f.zdhbtext2.Text = "乙"
