@@ -248,10 +248,8 @@ Partial Public Class main
         xApp.Application.DisplayAlerts = False
         xApp.EnableEvents = False
         allrows = 0
-        ' From here on errors are skipped rather than sent to eerror, so a file that fails to open
-        ' or save does not stop the loop. The handler below only covers starting the helper and
-        ' Excel.
-        On Error Resume Next
+        ' A file that fails to open or to save goes to eerror, so it is not reported as cleared.
+        ' Between the two, errors are skipped (a component or sheet that can't be removed).
         For t = 0 To filelist2.Items.Count - 1
             sname = filelist2.Items(t)
             ' Selecting the current item shows the user which file is being processed.
@@ -260,8 +258,9 @@ Partial Public Class main
             If yespassradio.Checked = False Then
                 xWBk = xApp.Workbooks.Open(sname)
             Else
-                xWBk = xApp.Workbooks.Open(sname, , 1, , , passwordtext.Text)
+                xWBk = xApp.Workbooks.Open(sname, , , , passwordtext.Text)
             End If
+            On Error Resume Next
             jdlabel2.Text = "正在删除文件:" & sname & "宏"
             For i = 1 To xWBk.Sheets.Count
                 xWSh = xWBk.Sheets(i)
@@ -318,9 +317,11 @@ Partial Public Class main
                 End If
             Next
             ' The workbook is saved over its own file.
+            On Error GoTo eerror
             xWBk.Save()
             xWBk.Close()
         Next
+        On Error Resume Next
 
         If stophbbz = True Then
             xWBk.Close()
@@ -346,7 +347,7 @@ eerror:
         strerror = strerror & "     1、请把你的文件发给软件作者分析具体原因。     " & vbCrLf & vbCrLf
         strerror = strerror & "     2、你也可以重新设置再试试。     "
         MsgBox(strerror, vbCritical, "Excel合并精灵")
-        xApp.Quit()
+        If xApp IsNot Nothing Then xApp.Quit()
         Shell(Application.StartupPath & "\vbanorun.exe", AppWinStyle.NormalFocus)
         pubthread.Abort()
     End Sub

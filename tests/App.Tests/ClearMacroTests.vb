@@ -123,4 +123,38 @@ Public Class ClearMacroTests
         Assert.Equal((1, 1, True), Kept(xls))
         Assert.Equal(Data, Books.Rows(xls, "表一"))
     End Sub
+
+    <Fact>
+    Public Sub PasswordOptionStillSavesTheFile()
+        Dim xlsm As String = Macro(Path.Combine(Books.NewFolder(), "宏.xlsm"))
+        Using f As main = Window.Open(), d As New Dialogs("Yes", "Yes", "Yes")
+            f.filelist2.Items.Add(xlsm)
+            f.delmacrocheck.Checked = True
+            f.yespassradio.Checked = True
+            f.passwordtext.Text = "pw"
+            f.threaddelmac()
+            Assert.Equal("你选择的文件宏已清除完毕！", d.Messages.Last())
+        End Using
+        Assert.Equal({"表一"}, Books.SheetNames(xlsm))
+        Assert.Equal((0, 0, False), Kept(xlsm))
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatFailsToOpenIsNotReportedCleared()
+        Dim dir As String = Books.NewFolder()
+        Dim xls As String = Macro(Path.Combine(dir, "宏.xls")), bad As String = Path.Combine(dir, "坏.xls")
+        IO.File.WriteAllText(bad, "不是工作簿")
+        ' The error handler ends with pubthread.Abort(): here a thread that has already ended.
+        pubthread = New Threading.Thread(Sub() Return)
+        pubthread.Start()
+        pubthread.Join()
+        Using f As main = Window.Open(), d As New Dialogs("Yes", "Yes", "Yes")
+            f.filelist2.Items.AddRange({xls, bad})
+            f.delmacrocheck.Checked = True
+            f.threaddelmac()
+            Assert.StartsWith("     当你看到该提示时", d.Messages.Last())
+            Assert.DoesNotContain("你选择的文件宏已清除完毕！", d.Messages)
+        End Using
+        Assert.Equal({"表一"}, Books.SheetNames(xls))
+    End Sub
 End Class
