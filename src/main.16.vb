@@ -34,19 +34,6 @@ Partial Public Class main
             If MsgBox(fa + "方案已经存在,是否覆盖?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "bellanix") = MsgBoxResult.No Then Exit Sub
         End If
 
-        ' hbfsop codes 1 to 10, one per radio button. The load handler maps the same numbers back,
-        ' so both lists must change together.
-        If hzhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "1", fan1) 'hbfsop合并方式：  1、汇总合并  2、分块合并 
-        If fkhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "2", fan1)
-        If dwjhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "3", fan1)
-        If gzbhzradio.Checked = True Then WriteINI("hbsz", "hbfsop", "4", fan1)
-        If dygszljradio.Checked = True Then WriteINI("hbsz", "hbfsop", "5", fan1)
-        If dygsjljradio.Checked = True Then WriteINI("hbsz", "hbfsop", "6", fan1)
-        If jdlhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "7", fan1)
-        If znlhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "8", fan1)
-        If gjzdygsz.Checked = True Then WriteINI("hbsz", "hbfsop", "9", fan1)
-        If gjzdyglj.Checked = True Then WriteINI("hbsz", "hbfsop", "10", fan1)
-
         ' Only modes 5, 6, 9 and 10 store the cell range. The load handler reads these keys for
         ' exactly the same four codes.
         If dygszljradio.Checked Or dygsjljradio.Checked Or gjzdygsz.Checked Or gjzdyglj.Checked Then
@@ -83,6 +70,20 @@ Partial Public Class main
             End If
 
         End If
+
+        ' hbfsop codes 1 to 10, one per radio button. The load handler maps the same numbers back,
+        ' so both lists must change together. They are written after the cell range is checked, so
+        ' a save stopped there leaves no mode 5, 6, 9 or 10 without its cell range keys.
+        If hzhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "1", fan1) 'hbfsop合并方式：  1、汇总合并  2、分块合并 
+        If fkhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "2", fan1)
+        If dwjhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "3", fan1)
+        If gzbhzradio.Checked = True Then WriteINI("hbsz", "hbfsop", "4", fan1)
+        If dygszljradio.Checked = True Then WriteINI("hbsz", "hbfsop", "5", fan1)
+        If dygsjljradio.Checked = True Then WriteINI("hbsz", "hbfsop", "6", fan1)
+        If jdlhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "7", fan1)
+        If znlhbradio.Checked = True Then WriteINI("hbsz", "hbfsop", "8", fan1)
+        If gjzdygsz.Checked = True Then WriteINI("hbsz", "hbfsop", "9", fan1)
+        If gjzdyglj.Checked = True Then WriteINI("hbsz", "hbfsop", "10", fan1)
 
         If jshb.Checked = True Then WriteINI("hbsz", "hbsheetop", "1", fan1)  'hbsheetop 合并表操作 1:仅合并第一张表，2:仅合并最后一张表，3：合并当前excel的全部表，4：合并指定序号的表,5:合并指定名称的表
         If oshb.Checked = True Then WriteINI("hbsz", "hbsheetop", "2", fan1)
@@ -408,14 +409,15 @@ Partial Public Class main
         sz = sz & vbCrLf
         Dim szk2 As String
         Dim szk As String = System.IO.File.ReadAllText(Application.StartupPath + "\szk.z", System.Text.Encoding.Default)
-        ' "name+CRLF" matches entries followed by another line. Otherwise "CRLF+name" matches the
-        ' last entry, which has no trailing CRLF.
-        If InStr(szk, sz) > 0 Then
-            szk2 = Replace(szk, sz, "")
+        ' Only a whole line matches: "CRLF+name+CRLF" with a CRLF put before the list matches
+        ' entries followed by another line. Otherwise, with a CRLF put after it, the same matches
+        ' the last entry, which has no trailing CRLF.
+        If InStr(vbCrLf & szk, vbCrLf & sz) > 0 Then
+            szk2 = Mid(Replace(vbCrLf & szk, vbCrLf & sz, vbCrLf), 3)
             norepeat = True
         Else
-            If InStr(szk, sz1) > 0 Then
-                szk2 = Replace(szk, vbCrLf + sz1, "")
+            If InStr(szk & vbCrLf, vbCrLf + sz1 + vbCrLf) > 0 Then
+                szk2 = Replace(szk & vbCrLf, vbCrLf + sz1 + vbCrLf, "")
                 norepeat = True
             End If
         End If

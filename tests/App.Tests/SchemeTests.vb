@@ -16,6 +16,7 @@ Public Class SchemeTests
             File.WriteAllText(Path.Combine(dir, pair.Key), pair.Value)
         Next
         File.Delete(Path.Combine(dir, "月报.ini"))
+        File.Delete(Path.Combine(dir, "年报.ini"))
     End Sub
 
     <Fact>
@@ -83,6 +84,42 @@ Public Class SchemeTests
                           "旧方案方案文件不存", "确实要删除 旧方案 方案吗?"}, d.Messages.Take(6).ToArray())
             Assert.Equal("默认设置", File.ReadAllText(Path.Combine(dir, "szk.z")))
             Assert.DoesNotContain("旧方案", f.szcom.Items.Cast(Of String)())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeleteTakesOnlyTheWholeLineOfTheName()
+        File.WriteAllText(Path.Combine(dir, "szk.z"), "默认设置" & vbCrLf & "新月报" & vbCrLf & "月报" & vbCrLf & "年报表" & vbCrLf & "年报")
+        File.Copy(Path.Combine(dir, "默认设置.ini"), Path.Combine(dir, "月报.ini"), True)
+        File.Copy(Path.Combine(dir, "默认设置.ini"), Path.Combine(dir, "年报.ini"), True)
+        Using f As main = Window.Open()
+            ' 月报 is also the tail of 新月报, followed by a line break.
+            f.szcom.SelectedItem = "月报"
+            Using d As New Dialogs("Yes")
+                Window.Handle(f, "Button3_Click_1")
+            End Using
+            Assert.Equal("默认设置" & vbCrLf & "新月报" & vbCrLf & "年报表" & vbCrLf & "年报", File.ReadAllText(Path.Combine(dir, "szk.z")))
+            ' The last entry 年报 is also the start of 年报表.
+            f.szcom.SelectedItem = "年报"
+            Using d As New Dialogs("Yes")
+                Window.Handle(f, "Button3_Click_1")
+            End Using
+            Assert.Equal("默认设置" & vbCrLf & "新月报" & vbCrLf & "年报表", File.ReadAllText(Path.Combine(dir, "szk.z")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OverwriteStoppedForAMissingColumnKeepsTheSchemeLoadable()
+        Using f As main = Window.Open(), d As New Dialogs("OK", "Yes", "OK")
+            f.szcom.Text = "月报"
+            Window.Handle(f, "Button11_Click")
+            f.dygszljradio.Checked = True
+            f.Combo3.SelectedIndex = -1
+            Window.Handle(f, "Button11_Click")
+            Assert.Equal("请设置单元格数值/数据汇总合并的起始列！", d.Messages.Last())
+            f.szcom.SelectedIndex = -1
+            f.szcom.SelectedItem = "月报"
+            Assert.True(f.hzhbradio.Checked)
         End Using
     End Sub
 End Class
