@@ -23,12 +23,13 @@ Partial Public Class main
         If firstrun = False Then Exit Sub
         firstrun = False
         ' The scheme list is read with the system default ANSI code page. The first line is added
-        ' before the loop, so every line, including the first, becomes one item.
+        ' before the loop, so every line, including the first, becomes one item; an empty file
+        ' gives none.
         Dim sr1 As New StreamReader(Application.StartupPath & "\" & "szk.z", System.Text.Encoding.Default)
         szcom.Items.Clear()
         str1 = ""
         str1 = sr1.ReadLine
-        szcom.Items.Add(str1)
+        If str1 IsNot Nothing Then szcom.Items.Add(str1)
         Do While sr1.EndOfStream = False
             str1 = sr1.ReadLine
             szcom.Items.Add(str1)

@@ -19,6 +19,24 @@ Public Class WindowTests
     End Sub
 
     <Fact>
+    Public Sub StartWithAnEmptySchemeListLoadsTheCurrentScheme()
+        Dim list As String = Path.Combine(Application.StartupPath, "szk.z"), kept As String = File.ReadAllText(list)
+        File.WriteAllText(list, "")
+        Try
+            Using f As main = Window.Open()
+                Assert.Empty(f.szcom.Items)
+                Assert.True(f.hzhbradio.Checked)
+                Assert.Equal("合并后的excel文件", f.hbfilename.Text)
+            End Using
+        Finally
+            ' A reader left open by a failed start is let go before the list is written back.
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+            File.WriteAllText(list, kept)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TopButtonsShowTheirPanelWithTheHighlight()
         Using f As main = Window.Open()
             Dim buttons() As Label = {f.hbbt, f.szbt, f.zcbt, f.clearbt, f.helpbt, f.fgbt}
