@@ -23,7 +23,7 @@ Module Module1
         For i = Len(sFileName) To 1 Step -1
             If InStr(". ", Mid(sFileName, i, 1)) Then Exit For
         Next
-        GetFileExt = Right(sFileName, Len(sFileName) - i)
+        If i > 0 AndAlso Mid(sFileName, i, 1) = "." Then GetFileExt = Right(sFileName, Len(sFileName) - i) Else GetFileExt = ""
     End Function
 
     Public Sub killexcel()

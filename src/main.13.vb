@@ -350,9 +350,8 @@ tcs:
             icount = filelistbox.Items.Count
             Dim index As Integer
             index = filelistbox.SelectedIndex
-            ' The buffer has slots 0 to 10000. A longer list raises IndexOutOfRangeException in
-            ' the copy loop.
-            Dim iteminfo(10000) As String
+            ' The buffer has one slot per item.
+            Dim iteminfo(icount) As String
             For n = 0 To filelistbox.Items.Count - 1
                 iteminfo(n) = filelistbox.Items(n)
             Next
@@ -384,7 +383,7 @@ tcs:
             icount = filelistbox.Items.Count
             Dim index As Integer
             index = filelistbox.SelectedIndex
-            Dim iteminfo(10000) As String
+            Dim iteminfo(icount) As String
             For n = 0 To filelistbox.Items.Count - 1
                 iteminfo(n) = filelistbox.Items(n)
             Next
@@ -418,7 +417,7 @@ tcs:
             icount = filelistbox.Items.Count
             Dim index As Integer
             index = filelistbox.SelectedIndex
-            Dim iteminfo(10000) As String
+            Dim iteminfo(icount) As String
             For n = 0 To filelistbox.Items.Count - 1
                 iteminfo(n) = filelistbox.Items(n)
             Next

@@ -209,9 +209,8 @@ Partial Public Class main
             Next
             If szsrag = False Then
                 szcom.Items.Add(fa)
-                ' InStr matches any substring, so a name that is part of an already listed name
-                ' (e.g. "A" inside "AB") counts as present and is not written.
-                If Not InStr(qsz, fa) > 0 Then
+                ' Only a whole line of the index counts as present ("A" is not found in "AB").
+                If Not InStr(vbCrLf & qsz & vbCrLf, vbCrLf & fa & vbCrLf) > 0 Then
                     System.IO.File.WriteAllText(Application.StartupPath + "\szk.z", szk, System.Text.Encoding.Default)
                 End If
             End If

@@ -45,9 +45,9 @@ Partial Public Class main
 
     Private Sub filelistbox_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles filelistbox.DragDrop
         For Each File As String In e.Data.GetData(DataFormats.FileDrop)
-            ' This takes the text after the last dot. For "d.xlsx", InStrRev gives 2, so Mid(File,
-            ' 3, 4) = "xlsx". A path with no dot yields the whole path and is rejected.
-            Dim fileinfo As String = Mid(File, InStrRev(File, ".") + 1, Len(File) - InStrRev(File, "."))
+            ' This takes the text after the last dot, in lower case. For "d.xlsx", InStrRev gives 2,
+            ' so Mid(File, 3, 4) = "xlsx". A path with no dot yields the whole path and is rejected.
+            Dim fileinfo As String = LCase(Mid(File, InStrRev(File, ".") + 1, Len(File) - InStrRev(File, ".")))
             If fileinfo = "xls" Or fileinfo = "xlsx" Or fileinfo = "csv" Then
                 ' Each accepted file goes into both lists so they stay in step. threaddelmac reads
                 ' only filelist2. Dropping a file twice adds it twice, and it is then processed
@@ -75,7 +75,7 @@ Partial Public Class main
     Private Sub filelist2_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles filelist2.DragDrop
 
         For Each File As String In e.Data.GetData(DataFormats.FileDrop)
-            Dim fileinfo As String = Mid(File, InStrRev(File, ".") + 1, Len(File) - InStrRev(File, "."))
+            Dim fileinfo As String = LCase(Mid(File, InStrRev(File, ".") + 1, Len(File) - InStrRev(File, ".")))
             If fileinfo = "xls" Or fileinfo = "xlsx" Or fileinfo = "csv" Then
                 sender.Items.Add(File)
                 filelistbox.Items.Add(File)
@@ -118,7 +118,7 @@ Partial Public Class main
         ' The end row and hbprorow exclude each other. The chain stops after one step: clearing
         ' hbprorow leaves it empty, and setting hbendrow to "0" fails the > 0 test.
         If Not hbendrow.Text = "" Then
-            If CLng(hbendrow.Text) > 0 Then
+            If Val(hbendrow.Text) > 0 Then
                 hbprorow.Text = ""
             End If
         End If
@@ -139,7 +139,7 @@ Partial Public Class main
 
     Private Sub hbprorow_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles hbprorow.TextChanged
         If Not hbprorow.Text = "" Then
-            If CLng(hbprorow.Text) > 0 Then
+            If Val(hbprorow.Text) > 0 Then
                 hbendrow.Text = "0"
             End If
         End If
