@@ -138,7 +138,7 @@ Public Class CellMergeTests
         Dim dir = Application.StartupPath, szk = File.ReadAllText(Path.Combine(dir, "szk.z"))
         Const Range As String = "请设置单元格数值/数据汇总合并的"
         Try
-            Using f As main = Window.Open(), d As New Dialogs("OK", "Yes", "OK", "Yes", "OK", "Yes", "OK", "Yes")
+            Using f As main = Window.Open(), d As New Dialogs("OK", "OK", "Yes", "OK", "Yes", "OK", "Yes")
                 f.szcom.Text = "区域"
                 f.dygszljradio.Checked = True
                 f.Combo3.SelectedIndex = -1
@@ -152,7 +152,7 @@ Public Class CellMergeTests
                 f.gjzdygsz.Checked = True : f.dygszsjstartrow.Text = ""
                 Window.Handle(f, "Button11_Click")
                 Dim exists = "区域方案已经存在,是否覆盖?"
-                Assert.Equal({Range & "起始列！", exists, Range & "终止列！", exists, Range & "起始行！", exists, Range & "终止行！", exists, "区域 方案保存成功！"}, d.Messages.ToArray())
+                Assert.Equal({Range & "起始列！", Range & "终止列！", exists, Range & "起始行！", exists, Range & "终止行！", exists, "区域 方案保存成功！"}, d.Messages.ToArray())
 
                 f.hbstartrow.Text = ""
                 f.hbsavedir.Text = Books.NewFolder()
@@ -160,7 +160,7 @@ Public Class CellMergeTests
                 f.gjzdyglj.Checked = True
                 f.gjzflsjljhb()
                 Dim halt = {"合并过程中请不要启动Excel程序！", KeyTrial, "本机所装的Excel可能不是完整版的，请联系软件作者获取完整版的Excel！"}
-                Assert.Equal(halt.Concat(halt), d.Messages.Skip(9))
+                Assert.Equal(halt.Concat(halt), d.Messages.Skip(8))
                 Assert.Empty(Directory.GetFiles(f.hbsavedir.Text))
             End Using
         Finally
