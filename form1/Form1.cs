@@ -251,16 +251,10 @@ namespace ExcelMerge {
 											if (cellType == NPOI.SS.UserModel.CellType.Numeric) {
 												// Numeric cells with a date format are copied as
 												// DateTime with that format so they keep their date
-												// meaning. One style is made per format, as a
-												// workbook holds only so many styles.
+												// meaning.
 												if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(iCell)) {
 													cell.SetCellValue(iCell.DateCellValue);
-													string dataFormat = iCell.CellStyle.GetDataFormatString();
-													if (!dateStyles.ContainsKey(dataFormat)) {
-														dateStyles[dataFormat] = workbook2.CreateCellStyle();
-														dateStyles[dataFormat].DataFormat = workbook2.CreateDataFormat().GetFormat(dataFormat);
-													}
-													cell.CellStyle = dateStyles[dataFormat];
+													cell.CellStyle = DateStyle(workbook2, dateStyles, iCell.CellStyle.GetDataFormatString());
 												} else {
 													cell.SetCellValue(iCell.NumericCellValue);
 												}
@@ -477,12 +471,7 @@ namespace ExcelMerge {
 									if (cellType == NPOI.SS.UserModel.CellType.Numeric) {
 										if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(iCell)) {
 											cell.SetCellValue(iCell.DateCellValue);
-											string dataFormat = iCell.CellStyle.GetDataFormatString();
-											if (!dateStyles.ContainsKey(dataFormat)) {
-												dateStyles[dataFormat] = workbook2.CreateCellStyle();
-												dateStyles[dataFormat].DataFormat = workbook2.CreateDataFormat().GetFormat(dataFormat);
-											}
-											cell.CellStyle = dateStyles[dataFormat];
+											cell.CellStyle = DateStyle(workbook2, dateStyles, iCell.CellStyle.GetDataFormatString());
 										} else {
 											cell.SetCellValue(iCell.NumericCellValue);
 										}
@@ -677,6 +666,16 @@ namespace ExcelMerge {
 			if (e.KeyChar != '\b' && (e.KeyChar < '0' || e.KeyChar > '9')) {
 				e.Handled = true;
 			}
+		}
+
+		// The style of a date cell copied into book: one per date format, kept in styles, as a
+		// workbook holds only so many styles.
+		private static NPOI.SS.UserModel.ICellStyle DateStyle(NPOI.SS.UserModel.IWorkbook book, Dictionary<string, NPOI.SS.UserModel.ICellStyle> styles, string format) {
+			if (!styles.ContainsKey(format)) {
+				styles[format] = book.CreateCellStyle();
+				styles[format].DataFormat = book.CreateDataFormat().GetFormat(format);
+			}
+			return styles[format];
 		}
 
 		private void tb_sheetMergeNPOI_KeyPress(object sender, KeyPressEventArgs e) {
