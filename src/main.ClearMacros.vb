@@ -97,9 +97,9 @@ Partial Public Class main
     End Sub
 
     Private Sub hbstartrow_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles hbstartrow.KeyPress
-        ' ChrW(8) is Backspace and stays allowed so entries can be erased. Only this field also
+        ' Backspace stays allowed so entries can be erased. Only this field also
         ' accepts a comma. KeyPress filters typed keys only, not pasted text.
-        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ChrW(8) Or e.KeyChar = ","c Then
+        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back Or e.KeyChar = ","c Then
             e.Handled = False
         Else
             e.Handled = True
@@ -107,7 +107,7 @@ Partial Public Class main
     End Sub
 
     Private Sub hbendrow_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles hbendrow.KeyPress
-        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ChrW(8) Then
+        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back Then
             e.Handled = False
         Else
             e.Handled = True
@@ -126,7 +126,7 @@ Partial Public Class main
     End Sub
 
     Private Sub hbprorow_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles hbprorow.KeyPress
-        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ChrW(8) Then
+        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back Then
             e.Handled = False
         Else
             e.Handled = True
@@ -145,7 +145,7 @@ Partial Public Class main
         End If
     End Sub
     Private Sub hbkwrow_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
-        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ChrW(8) Then
+        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back Then
             e.Handled = False
         Else
             e.Handled = True
@@ -156,7 +156,7 @@ Partial Public Class main
 
     End Sub
     Private Sub dygszsjstartrow_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles dygszsjstartrow.KeyPress
-        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ChrW(8) Then
+        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back Then
             e.Handled = False
         Else
             e.Handled = True
@@ -168,7 +168,7 @@ Partial Public Class main
     End Sub
 
     Private Sub dygszsjendrow_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles dygszsjendrow.KeyPress
-        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ChrW(8) Then
+        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back Then
             e.Handled = False
         Else
             e.Handled = True

@@ -9,7 +9,7 @@ Partial Public Class main
     ''' Adds every .xls*, and .csv file under the chosen folder, subfolders included, to
     ''' filelistbox.
     ''' </summary>
-    Private Sub Label53_Click(sender As System.Object, e As System.EventArgs) Handles selfolder.Click
+    Private Sub selfolder_Click_1(sender As System.Object, e As System.EventArgs) Handles selfolder.Click
         Dim s As String
         Dim tcsfile As String
         Dim sfiles As String
@@ -154,7 +154,7 @@ tcs:
     ''' <summary>
     ''' Opens the zcbdxz form modally.
     ''' </summary>
-    Private Sub Label53_Click_2(sender As System.Object, e As System.EventArgs) Handles Button4.Click
+    Private Sub Button4_Click(sender As System.Object, e As System.EventArgs) Handles Button4.Click
         zcbdxz.ShowDialog()
     End Sub
 
@@ -292,7 +292,7 @@ tcs:
     ''' Adds the selected files to both filelistbox and filelist2. It remembers their folder under
     ''' hbsz/selfilepath in sz.ini, the same key Button9 reads.
     ''' </summary>
-    Private Sub Label53_Click_3(sender As System.Object, e As System.EventArgs) Handles Button7.Click
+    Private Sub Button7_Click(sender As System.Object, e As System.EventArgs) Handles Button7.Click
         Dim spath As String
         OpenFileDialog1.Multiselect = True
         OpenFileDialog1.InitialDirectory = GetINI("hbsz", "selfilepath", "", Application.StartupPath + "\sz.ini")
@@ -689,18 +689,18 @@ tcs:
     End Sub
 
     ''' <summary>
-    ''' Blocks every key except digits and backspace, Chr(8). Char.IsDigit also accepts non-ASCII
+    ''' Blocks every key except digits and backspace. Char.IsDigit also accepts non-ASCII
     ''' decimal digits such as full-width ones.
     ''' </summary>
-    Private Sub TextBox2_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles fgrow.KeyPress
-        If Char.IsDigit(e.KeyChar) Or e.KeyChar = Chr(8) Then
+    Private Sub fgrow_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles fgrow.KeyPress
+        If Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back Then
             e.Handled = False
         Else
             e.Handled = True
         End If
     End Sub
 
-    Private Sub TextBox2_TextChanged(sender As System.Object, e As System.EventArgs) Handles fgrow.TextChanged
+    Private Sub fgrow_TextChanged(sender As System.Object, e As System.EventArgs) Handles fgrow.TextChanged
 
     End Sub
 End Class

@@ -81,7 +81,7 @@ Public Class ClearMacroTests
         Try
             Using f As main = Window.Open(), d As New Dialogs(xlsm & "|" & xls & "|" & plain, "OK", "Yes", "Yes", "Yes", "Yes", "Yes")
                 Window.Handle(f, "clearbt_Click")
-                Window.Handle(f, "Label53_Click_3")
+                Window.Handle(f, "Button7_Click")
                 f.delmacrocheck.Checked = True
                 f.threaddelmac()
                 Dim ask As String = "当前文件中有隐藏工作表:{0}，是否将其删除？"

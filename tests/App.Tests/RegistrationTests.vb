@@ -15,7 +15,7 @@ Public Class RegistrationTests
         Directory.CreateDirectory(Path.GetDirectoryName(request))
         File.Delete(request)
         Using f As main = Window.Open(), d As New Dialogs("cpubd,OK_Button,Cancel_Button", "OK")
-            Window.Handle(f, "Label53_Click_2")
+            Window.Handle(f, "Button4_Click")
             Assert.Equal({"注册向导", "注册申请文件已在桌面上生成。"}, d.Messages.ToArray())
         End Using
         Assert.Equal("1", GetINI("zchardware", "hardware", "", hardwareIni))
