@@ -14,7 +14,6 @@ Partial Public Class main
     Sub sttost()
         Dim plantcode As String
         Dim tempstr As String
-        Dim myfile As String
         zcjcbool = False
         Dim jxz As Integer
         Dim tempstr1 As String
@@ -282,8 +281,7 @@ Partial Public Class main
                     GoTo quitshowsheet
                 End If
 
-                myfile = "正在合并文件:" + filelistbox.Items.Item(j)
-                jdlabel.Text = myfile
+                jdlabel.Text = "正在合并文件:" + filelistbox.Items.Item(j)
                 recordendrow = 0
                 recordstartrow = 0
                 invalidrecord = 0
@@ -331,8 +329,7 @@ Partial Public Class main
                 If Combo2.SelectedIndex >= 0 And j > 0 Then
                     tempstr = Convert.ToString(tempsheet.Cells(masterrecordcount, Combo2.SelectedIndex + 1).Value)
                     Do While tempstr = "" And masterrecordcount > insheetnum
-                        myfile = "正在去掉空行:" + Str(masterrecordcount)
-                        jdlabel.Text = myfile
+                        jdlabel.Text = "正在去掉空行:" + Str(masterrecordcount)
                         masterrecordcount = masterrecordcount - 1
                         tempstr = Convert.ToString(tempsheet.Cells(masterrecordcount, Combo2.SelectedIndex + 1).Value)
                     Loop

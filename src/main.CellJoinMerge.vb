@@ -7,7 +7,6 @@ Partial Public Class main
 
     Sub dygsjljhb()
         Dim reIndex As Long
-        Dim commstr As String
         Dim hddeviceId As String
         ' The registration state is cleared first so a result from an earlier run is not reused.
         zcjcbool = False
@@ -388,8 +387,7 @@ Partial Public Class main
                     Exit For
                 End If
 
-                commstr = "正在合并文件:" + filelistbox.Items(j)
-                jdlabel.Text = commstr
+                jdlabel.Text = "正在合并文件:" + filelistbox.Items(j)
 
                 ' Both row bounds are text converted implicitly to Long, so non-numeric text
                 ' raises an exception here. If the start row is above the end row, the loop does

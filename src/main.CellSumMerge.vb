@@ -25,7 +25,6 @@ Partial Public Class main
         Dim XlsFlag As Boolean  '当前的excel文件是否已经打开,时间被汇总文件
         Dim BaseFlag As Boolean '基础excel文件是否已经打开
         Dim LastRow As Long '保存最后一行
-        Dim jditext As String ' '保存进度条的数字
         Dim c As Long '保存当前步骤的计算中循环值
         Dim d As Long  '保存当前步骤的计算中循环值极限值
         Dim e As String  '保存当前的EXCEL文件名
@@ -349,8 +348,7 @@ Partial Public Class main
                     Exit For
                 End If
 
-                jditext = "正在合并文件:" + filelistbox.Items(j)
-                jdlabel.Text = jditext
+                jdlabel.Text = "正在合并文件:" + filelistbox.Items(j)
 
                 ' The row boxes go through CLng, so a non-numeric entry throws here. The columns
                 ' are combo indices plus one: index 0 is column A.

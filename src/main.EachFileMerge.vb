@@ -26,7 +26,6 @@ Partial Public Class main
         Dim str As String
         Dim strcopybegin As Integer, hbsavestr As String
         Dim begincopybool As Boolean
-        Dim tagstr As String
         Dim unsheetcount As Long
         Dim shtj As Integer
         Dim sheetxh As Long
@@ -263,8 +262,7 @@ Partial Public Class main
                 If stophbbz = True Then
                     GoTo hbEND
                 End If
-                tagstr = "正在合并文件:" + filelistbox.Items(j)
-                Me.jdlabel.Text = tagstr
+                Me.jdlabel.Text = "正在合并文件:" + filelistbox.Items(j)
                 shtcolcount = 0
                 hbhssheetrowcount = 0
                 sheetcol = 0
@@ -348,8 +346,7 @@ Partial Public Class main
                 If Combo2.SelectedIndex >= 0 Then
                     hbsavestr = Convert.ToString(sh6.Cells(hdhbsheetrow, Combo2.SelectedIndex + 1).Value)
                     Do While hbsavestr = "" And hdhbsheetrow > startrow
-                        tagstr = "正在去掉空行:" + Str(hdhbsheetrow)
-                        Me.jdlabel.Text = tagstr
+                        Me.jdlabel.Text = "正在去掉空行:" + Str(hdhbsheetrow)
                         hdhbsheetrow = hdhbsheetrow - 1
                         hbsavestr = Convert.ToString(sh6.Cells(hdhbsheetrow, Combo2.SelectedIndex + 1).Value)
                     Loop

@@ -7,7 +7,7 @@ Partial Public Class main
         Dim wkbname As String, newwkb As Excel.Workbook
         zcjcbool = False
         Dim wkbid As Integer, zrid As Long, pbid As Long, path1 As String, saveas1 As String, Srow As Long, Jsrow As Long, y As Integer, newwks1 As Excel.Worksheet, path As String, newwks As Excel.Worksheet, sheetid As Integer, n1 As Integer
-        Dim m As String, Lrow As Long, i As Boolean, pasterow As Long, zzlrow As Long, l As Long, boolerabc As Boolean = False
+        Dim Lrow As Long, i As Boolean, pasterow As Long, zzlrow As Long, l As Long, boolerabc As Boolean = False
         Dim cpuserial, xph As String, as667 As Integer
         cpuserial = Application.StartupPath + "\zchardware.ini"
         xph = GetINI("zchardware", "hardware", "", cpuserial)
@@ -187,8 +187,7 @@ Partial Public Class main
                 End If
 
                 If stophbbz = True Then Exit For
-                m = "正在合并文件:" + CStr(filelistbox.Items(wkbid))
-                jdlabel.Text = m
+                jdlabel.Text = "正在合并文件:" + CStr(filelistbox.Items(wkbid))
                 lrowcl = 0
                 lccl = 0
                 Lrow = 0

@@ -236,8 +236,7 @@ Partial Public Class main
                     asheet = bk.Sheets(allwbnum)
                 End If
                 If stophbbz = True Then GoTo treturn
-                msg = "正在合并文件:" + filelistbox.Items.Item(ix)
-                jdlabel.Text = msg
+                jdlabel.Text = "正在合并文件:" + filelistbox.Items.Item(ix)
                 gnr = 0
                 lints = 0
                 sgs = 0
@@ -331,8 +330,7 @@ Partial Public Class main
                                 ' Walks up past rows whose key column is empty. It never goes at
                                 ' or above the start row.
                                 Do While textstr = "" And Py1 > hbstartrw
-                                    msg = "正在去掉空行:" + Str(Py1)
-                                    jdlabel.Text = msg
+                                    jdlabel.Text = "正在去掉空行:" + Str(Py1)
                                     Py1 = Py1 - 1
                                     textstr = Convert.ToString(ssh.Cells(Py1, Combo2.SelectedIndex + 1).Value)
                                 Loop

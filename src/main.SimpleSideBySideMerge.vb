@@ -99,17 +99,15 @@ Partial Public Class main
         End If
 
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
-        Dim ii16384 As Long
-        Dim refavalue As System.Guid
+        Dim maxcolumns As Long
         Dim xlscns As Integer
-        refavalue = New System.Guid("00024500-0000-0000-C000-000000000046")
         xls = New Excel.Application
-        xlscns = CInt(Val(LTrim(RTrim(xls.Application.Version))))
+        xlscns = Val(LTrim(RTrim(xls.Application.Version)))
         ' Version 12 and later allow 16384 columns per sheet; earlier versions allow 256.
         If xlscns >= 12 Then
-            ii16384 = 16384
+            maxcolumns = 16384
         Else
-            ii16384 = 256
+            maxcolumns = 256
         End If
 
         If Mid(hbsavedir.Text, Len(hbsavedir.Text), 1) = "\" Then
@@ -247,7 +245,7 @@ Partial Public Class main
 
                 ' Example: with 250 columns already filled and 10 more on an older version's
                 ' 256-column limit, the merge stops here.
-                If icolsleast + iCols > ii16384 Then
+                If icolsleast + iCols > maxcolumns Then
                     MsgBox("超过了Excel的最大列限制，合并终止！", MsgBoxStyle.Information, "Excel合并精灵")
                     nbname.Close()
                     GoTo DDD

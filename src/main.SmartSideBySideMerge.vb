@@ -92,16 +92,16 @@ Partial Public Class main
         MsgBox("合并过程中请不要启动Excel程序！", vbInformation, "Excel合并精灵")
         Dim j As Integer
         Dim FName As String
-        Dim excelxlUp As Long
+        Dim maxcolumns As Long
         Dim vers As Integer
         Dim hbfilepath As String
         Dim objExcelApp As New Excel.Application
         ' Version 12 and later have a 16384-column grid; older versions have 256.
         vers = Val(LTrim(RTrim(objExcelApp.Application.Version)))
         If vers >= 12 Then
-            excelxlUp = 16384
+            maxcolumns = 16384
         Else
-            excelxlUp = 256
+            maxcolumns = 256
         End If
         Dim hbsaveoldstr As String
         ' Ensures a trailing backslash so the file name can be appended, e.g. "D:\out" becomes
@@ -229,9 +229,7 @@ Partial Public Class main
                     Exit For
                 End If
                 Dim a, n1, n2, n3, n4, n6, n7, n8, n8n As Long
-                Dim n As String
-                n = "正在合并文件:" + filelistbox.Items(j)
-                jdlabel.Text = n
+                jdlabel.Text = "正在合并文件:" + filelistbox.Items(j)
                 n4 = 0
                 n1 = 0
                 n2 = 0
@@ -258,7 +256,7 @@ Partial Public Class main
                 End If
                 ' The columns already merged plus this sheet's columns must fit the grid, or the
                 ' whole merge stops.
-                If n6 + n3 > excelxlUp Then
+                If n6 + n3 > maxcolumns Then
                     MsgBox("超过了Excel的最大列限制，合并终止！", vbInformation, "Excel合并精灵")
                     caozuobook.Close()
                     Exit For
@@ -294,11 +292,11 @@ Partial Public Class main
                         ' These resets matter. If a Find below returns Nothing, reading .Column
                         ' raises an error that Resume Next skips, leaving the value at 0.
                         n8 = 0
-                        n6 = objsheet1.Range(objsheet1.Cells(1, 1), objsheet1.Cells(1, excelxlUp)).Find("*", , , , , Excel.XlSearchDirection.xlPrevious).Column
+                        n6 = objsheet1.Range(objsheet1.Cells(1, 1), objsheet1.Cells(1, maxcolumns)).Find("*", , , , , Excel.XlSearchDirection.xlPrevious).Column
                         ncoluln = LTrim(RTrim(Convert.ToString(cursheet.Cells(1, n7).value)))
                         ' Looks for an exact whole-cell header match in row 1. n8 = 0 means none
                         ' was found, and the column is appended after the last header, n6 + 1.
-                        n8 = objsheet1.Range(objsheet1.Cells(1, 1), objsheet1.Cells(1, excelxlUp)).Find(ncoluln, , , Excel.XlLookAt.xlWhole, , Excel.XlSearchDirection.xlPrevious).Column
+                        n8 = objsheet1.Range(objsheet1.Cells(1, 1), objsheet1.Cells(1, maxcolumns)).Find(ncoluln, , , Excel.XlLookAt.xlWhole, , Excel.XlSearchDirection.xlPrevious).Column
                         cursheet.Range(cursheet.Cells(2, n7), cursheet.Cells(n4, n7)).Copy()
                         Dim tempn1 As Long
                         If n8 <> 0 Then

@@ -71,15 +71,14 @@ Partial Public Class main
         Dim xlsheetsavexs As Excel.Worksheet = xlsavexs.Worksheets(1)
         xlsavexs.Application.DisplayAlerts = False
         Dim num, num2 As Int64
-        Dim sStr, savexiangming, filenameto, sheetname As String
+        Dim savexiangming, filenameto, sheetname As String
         '以上是判断注册状态的及申明一些变量和对象
         Dim xlbook2 As Excel.Workbook
         Dim xlsheet2 As Excel.Worksheet
         ' From here on, any failure, including a file that cannot be opened, ends at its1 whatever
         ' its cause.
         On Error GoTo its1
-        sStr = "正在打开 " & currentfile & " 文件"
-        jdlabel3.Text = sStr
+        jdlabel3.Text = "正在打开 " & currentfile & " 文件"
         xlbook2 = xlapp.Workbooks.Open(currentfile)
         xlsheet2 = xlbook2.Worksheets(1)
 
@@ -104,10 +103,10 @@ Partial Public Class main
         End If
 
         num = 0
-        ' Find("*") searching backward (direction 2, xlPrevious) wraps to the last non-empty cell,
+        ' Find("*") searching backward (xlPrevious) wraps to the last non-empty cell,
         ' so num2 is the last data row. On an empty sheet Find returns Nothing, and reading .Row
         ' raises an error that goes to its1.
-        num2 = xlsheet2.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, 2, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
+        num2 = xlsheet2.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, Excel.XlSearchDirection.xlPrevious, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
         Dim kk, kk2 As Int64
         ' kk is the last column of the used range, so a last row with blank cells on its right
         ' does not narrow it. It is used as the data width for every copy below.
@@ -119,27 +118,24 @@ Partial Public Class main
         End If
         If fgfs2.Checked = True Then
             Dim gjz As String = ""
-            sStr = "正在对关键字进行唯一性筛选"
-            jdlabel3.Text = sStr
+            jdlabel3.Text = "正在对关键字进行唯一性筛选"
             ' The unique keys are written to column kk+2, which leaves one blank column so the
             ' filter output stays apart from the table. AdvancedFilter treats row 1 as a header,
             ' so the key list starts with it. That is why y2 begins at 2 when the header box is
             ' ticked.
             xlsheet2.Range(xlsheet2.Cells(1, fggjzl.SelectedIndex + 1), xlsheet2.Cells(num2, fggjzl.SelectedIndex + 1)).AdvancedFilter(Excel.XlFilterAction.xlFilterCopy, , xlsheet2.Range(xlsheet2.Cells(1, kk + 2), xlsheet2.Cells(1, kk + 2)), True)
-            sStr = "正在对唯一性关键字进行临时存储"
-            jdlabel3.Text = sStr
+            jdlabel3.Text = "正在对唯一性关键字进行临时存储"
             xlsheet2.Range(xlsheet2.Cells(1, kk + 2), xlsheet2.Cells(num2, kk + 2)).Copy()
             xlsheetsavexs.Paste()
             ' Alerts are off and Close is not asked to save, so the helper column is not written
             ' back. Reopening the file gives the sheet without it.
             xlbook2.Close()
 
-            sStr = "再次打开 " & currentfile & " 文件"
-            jdlabel3.Text = sStr
+            jdlabel3.Text = "再次打开 " & currentfile & " 文件"
             xlbook2 = xlapp.Workbooks.Open(currentfile)
             xlsheet2 = xlbook2.Worksheets(1)
 
-            kk2 = xlsheetsavexs.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, 2, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
+            kk2 = xlsheetsavexs.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, Excel.XlSearchDirection.xlPrevious, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
 
             Do While (y2 <= kk2)
                 ' The stop flag is checked once per output file, so the file in progress is always
@@ -148,8 +144,7 @@ Partial Public Class main
                     GoTo outhere
                 End If
                 savexiangming = xlsheetsavexs.Cells(y2, 1).value
-                sStr = "正在生成 " & savexiangming & " 的分割文件"
-                jdlabel3.Text = sStr
+                jdlabel3.Text = "正在生成 " & savexiangming & " 的分割文件"
 
                 ' gjz holds the previous key, so a value equal to the one before it produces no
                 ' second file.
@@ -163,7 +158,7 @@ Partial Public Class main
                     xlsheet2.Range(xlsheet2.Cells(1, 1), xlsheet2.Cells(num2, kk)).SpecialCells(Excel.XlCellType.xlCellTypeVisible).Copy()
                     xlsheetsave.Paste()
                     Dim hangshusave, liehaoshusave As Int64
-                    hangshusave = xlsheetsave.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, 2, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
+                    hangshusave = xlsheetsave.UsedRange.Find("*", System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, Excel.XlSearchDirection.xlPrevious, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value).Row()
                     liehaoshusave = xlsheetsave.UsedRange.Column + xlsheetsave.UsedRange.Columns.Count - 1
                     ' For an unregistered copy the output is cut to 9 rows: the header plus the 8
                     ' data rows named in the earlier message.
@@ -217,8 +212,7 @@ Partial Public Class main
                     GoTo outhere
                 End If
                 num = num + 1
-                sStr = "正在生成第" & Str(num) & "个分割文件"
-                jdlabel3.Text = sStr
+                jdlabel3.Text = "正在生成第" & Str(num) & "个分割文件"
                 ' Numbers are not zero-padded, so files come out as name1, name2, … name10.
                 currentfile = filenameto & LTrim(RTrim(fgsavefile.Text)) & LTrim(RTrim(Str(num)))
                 xlbook = xlapp.Workbooks.Add

@@ -166,8 +166,7 @@ Partial Public Class main
             mylsht.Cells(ik + 2, 2) = "失败"
             nstrs = filelistbox.Items(0)
             filelistbox.SelectedIndex = 0
-            efilename = "正在打开文件:" + filelistbox.Items(0)
-            jdlabel.Text = efilename
+            jdlabel.Text = "正在打开文件:" + filelistbox.Items(0)
             If yespassradio.Checked = False Then
                 mygzb = exlapp.Workbooks.Open(nstrs)
             Else
@@ -231,8 +230,7 @@ Partial Public Class main
                 If stophbbz = True Then
                     GoTo ReturnAG
                 End If
-                efilename = "正在合并文件:" + filelistbox.Items(0)
-                jdlabel.Text = efilename
+                jdlabel.Text = "正在合并文件:" + filelistbox.Items(0)
                 k1 = 0
                 cx1 = 0
                 m = 0
@@ -364,8 +362,7 @@ ReturnAG:
             savek = savek + 1
             myname = myname + Trim(Str(savek))
         End If
-        efilename = "正在保存合并文件"
-        jdlabel.Text = efilename
+        jdlabel.Text = "正在保存合并文件"
         sht1.SaveAs(myname)
         mylxr.SaveAs(dir & "合并结果报告")
         mylxr.Application.DisplayAlerts = True
