@@ -397,7 +397,7 @@ Partial Public Class main
                     For k As Long = Combo3.SelectedIndex + 1 To Combo4.SelectedIndex + 1
                         jdlabel.Text = "正在汇总当前文件的第" & Str(i) & "行" & Str(k) & "列"
                         If stophbbz Then
-                            GoTo h1111
+                            GoTo hbstopend
                         End If
                         If Convert.ToString(m_worksheets.Cells(i, k).value) <> "" Then
                             ' Cell text is joined as a string, not summed. For example, "12" plus
@@ -434,7 +434,7 @@ continueDo2:
         Next
 
 ' A stop request lands here, so the partly merged result is still saved.
-h1111:
+hbstopend:
         If stophbbz And m_Workbooks IsNot mworkbooka Then
             m_Workbooks.Close()
         End If

@@ -7,7 +7,7 @@ Partial Public Class main
         Dim wkbname As String, newwkb As Excel.Workbook
         zcjcbool = False
         Dim wkbid As Integer, zrid As Long, pbid As Long, path1 As String, saveas1 As String, Srow As Long, Jsrow As Long, y As Integer, newwks1 As Excel.Worksheet, path As String, newwks As Excel.Worksheet, sheetid As Integer, n1 As Integer
-        Dim Lrow As Long, i As Boolean, pasterow As Long, zzlrow As Long, l As Long, boolerabc As Boolean = False
+        Dim Lrow As Long, i As Boolean, pasterow As Long, zzlrow As Long, l As Long
         Dim cpuserial, xph As String, as667 As Integer
         cpuserial = Application.StartupPath + "\zchardware.ini"
         xph = GetINI("zchardware", "hardware", "", cpuserial)
@@ -87,7 +87,7 @@ Partial Public Class main
         MsgBox("合并过程中请不要启动Excel程序！", MsgBoxStyle.Information, "Excel合并精灵")
 
         Dim lrowcl As Long, lccl As Long
-        Dim mybook As Excel.Workbook, new667cell As Excel.Range, ex As New Excel.Application
+        Dim mybook As Excel.Workbook, firstcell As Excel.Range, ex As New Excel.Application
         Dim jstzrid As Long, ZhID As Long, keycol As Long, startcol As Long, endcol As Long
         If Mid(hbsavedir.Text, Len(hbsavedir.Text), 1) = "\" Then
             saveas1 = hbsavedir.Text
@@ -192,8 +192,8 @@ Partial Public Class main
                 lccl = 0
                 Lrow = 0
                 With newwks
-                    new667cell = .Cells.Find("*", , , , , Excel.XlSearchDirection.xlNext)
-                    If IsNothing(new667cell) Then Continue Do
+                    firstcell = .Cells.Find("*", , , , , Excel.XlSearchDirection.xlNext)
+                    If IsNothing(firstcell) Then Continue Do
                     lrowcl = newwks.UsedRange.Rows.Count
                     ' The backward search from the range start wraps to the last non-empty cell,
                     ' whose row and column bound the copy.
