@@ -8,8 +8,8 @@ Partial Public Class main
 
     ''' <summary>
     ''' Checks registration, validates the form, then opens each listed workbook in a hidden Excel
-    ''' instance. Selected rows go into a same-named sheet of templatewb, a per-file result is
-    ''' written to masterwb's first sheet, and both workbooks are saved.
+    ''' instance. Selected rows go into a same-named sheet of mergedwb, a per-file result is
+    ''' written to reportwb's first sheet, and both workbooks are saved.
     ''' </summary>
     Sub sttost()
         Dim plantcode As String
@@ -128,12 +128,12 @@ Partial Public Class main
         On Error GoTo handle2
         Dim Excelapp As Excel.Application
         Dim openwb As Excel.Workbook
-        Dim templatewb As Excel.Workbook
-        Dim masterwb As Excel.Workbook
-        Dim mastersheet As Excel.Worksheet
+        Dim mergedwb As Excel.Workbook
+        Dim reportwb As Excel.Workbook
+        Dim sourcesheet As Excel.Worksheet
         Dim tempsheet As Excel.Worksheet
         Dim reportsheet As Excel.Worksheet
-        Dim invalidrecord As Long
+        Dim lastdatarow As Long
         Dim recordendrow As Long
         Dim recordstartrow As Long
         Dim maxrowcount As Long
@@ -155,17 +155,17 @@ Partial Public Class main
 
         End If
         mergefilename = dirstr + LTrim(RTrim(hbfilename.Text))
-        ' templatewb receives merged rows; masterwb only holds the report. DisplayAlerts is
+        ' mergedwb receives merged rows; reportwb only holds the report. DisplayAlerts is
         ' application-wide, so later SaveAs calls overwrite without prompting.
-        templatewb = Excelapp.Workbooks.Add
-        masterwb = Excelapp.Workbooks.Add
-        reportsheet = masterwb.Worksheets(1)
-        masterwb.Application.DisplayAlerts = False
+        mergedwb = Excelapp.Workbooks.Add
+        reportwb = Excelapp.Workbooks.Add
+        reportsheet = reportwb.Worksheets(1)
+        reportwb.Application.DisplayAlerts = False
         reportsheet.Cells(1, 1) = "文件名"
         reportsheet.Cells(1, 2) = "合并结果"
         Dim is256line As Boolean
         is256line = False
-        invalidrecord = 0
+        lastdatarow = 0
         Dim masterrecordcount As Long
         masterrecordcount = 1
         Dim limitmaxlinenumber As Integer
@@ -179,7 +179,7 @@ Partial Public Class main
 
         On Error Resume Next
         Dim j As Integer
-        tempsheet = templatewb.Sheets(1)
+        tempsheet = mergedwb.Sheets(1)
         ' Sheet row capacity of this Excel instance, used as the overflow limit for merged rows.
         maxrowcount = reportsheet.Rows.Count
         Dim intempstr As String
@@ -220,22 +220,22 @@ Partial Public Class main
                 If sheetnum > openwb.Sheets.Count Then
                     Exit Do
                 End If
-                mastersheet = openwb.Sheets.Item(sheetnum)
+                sourcesheet = openwb.Sheets.Item(sheetnum)
 
 
                 ' Removing the AutoFilter makes filtered-out rows visible, so the copy includes
                 ' them instead of only visible cells.
-                mastersheet.AutoFilterMode = False
+                sourcesheet.AutoFilterMode = False
                 If jshb.Checked = True Then
                     If sheetnum Mod 2 <> 0 Then
-                        mastersheet = openwb.Sheets(sheetnum)
+                        sourcesheet = openwb.Sheets(sheetnum)
                     Else
                         GoTo outsheet
                     End If
                 End If
                 If oshb.Checked = True Then
                     If sheetnum Mod 2 = 0 Then
-                        mastersheet = openwb.Sheets(sheetnum)
+                        sourcesheet = openwb.Sheets(sheetnum)
                     Else
                         GoTo outsheet
                     End If
@@ -243,38 +243,38 @@ Partial Public Class main
                 If zdhb1.Checked = True Then
                     ' The "@" delimiters make sheet 1 match "@1@" but not "@11@".
                     If InStr(1, zdhbtextstr, "@" + RTrim(LTrim(Str(sheetnum))) + "@", CompareMethod.Binary) > 0 Then
-                        mastersheet = openwb.Sheets(sheetnum)
+                        sourcesheet = openwb.Sheets(sheetnum)
                     Else
                         GoTo outsheet
                     End If
                 End If
                 If zdhb2.Checked = True Then
-                    If InStr(1, zdhbtextstr, "@" + mastersheet.Name + "@", CompareMethod.Binary) > 0 Then
-                        mastersheet = openwb.Sheets(sheetnum)
+                    If InStr(1, zdhbtextstr, "@" + sourcesheet.Name + "@", CompareMethod.Binary) > 0 Then
+                        sourcesheet = openwb.Sheets(sheetnum)
                     Else
                         GoTo outsheet
                     End If
                 End If
                 If allhb.Checked = True Then
-                    mastersheet = openwb.Sheets.Item(sheetnum)
+                    sourcesheet = openwb.Sheets.Item(sheetnum)
                 End If
                 Dim insheetname1 As String
                 Dim isbz As Boolean
                 isbz = False
-                insheetname1 = mastersheet.Name
+                insheetname1 = sourcesheet.Name
                 ' Rows from same-named sheets across all files accumulate in one target sheet.
                 ' Setting the counter past the end stops the search at the first match.
-                For inrecordcount = 1 To templatewb.Sheets.Count
-                    tempsheet = templatewb.Sheets(inrecordcount)
+                For inrecordcount = 1 To mergedwb.Sheets.Count
+                    tempsheet = mergedwb.Sheets(inrecordcount)
                     If tempsheet.Name = insheetname1 Then
                         isbz = True
-                        inrecordcount = templatewb.Sheets.Count + 1
+                        inrecordcount = mergedwb.Sheets.Count + 1
                     End If
                 Next inrecordcount
                 If isbz = False Then
                     ' Unmatched names get a new sheet appended after the last one.
-                    templatewb.Worksheets.Add(, templatewb.Sheets.Item(templatewb.Worksheets.Count))
-                    tempsheet = templatewb.Sheets(templatewb.Worksheets.Count)
+                    mergedwb.Worksheets.Add(, mergedwb.Sheets.Item(mergedwb.Worksheets.Count))
+                    tempsheet = mergedwb.Sheets(mergedwb.Worksheets.Count)
                     tempsheet.Name = insheetname1
                 End If
                 If stophbbz Then
@@ -284,12 +284,12 @@ Partial Public Class main
                 jdlabel.Text = "正在合并文件:" + filelistbox.Items.Item(j)
                 recordendrow = 0
                 recordstartrow = 0
-                invalidrecord = 0
-                invalidrecord = mastersheet.UsedRange.Rows.Count
+                lastdatarow = 0
+                lastdatarow = sourcesheet.UsedRange.Rows.Count
                 ' Find("*") backwards gives the last row with content, ignoring formatted but
                 ' empty rows; it replaces the UsedRange count on the line above.
-                invalidrecord = mastersheet.UsedRange.Find("*", , , , , Excel.XlSearchDirection.xlPrevious).Row
-                recordendrow = invalidrecord
+                lastdatarow = sourcesheet.UsedRange.Find("*", , , , , Excel.XlSearchDirection.xlPrevious).Row
+                recordendrow = lastdatarow
                 If recordendrow < insheetnum Then GoTo outsheet
                 ' Trailing rows are trimmed first; only when that count is 0 does the known-row
                 ' count set the end row directly. E.g. last row 120 with 2 excluded copies through
@@ -340,7 +340,7 @@ Partial Public Class main
                 If j > 0 Then masterrecordcount = masterrecordcount + 1
                 ' Only an error of the copy or paste below keeps the file's "失败" mark.
                 Err.Clear()
-                mastersheet.Range(mastersheet.Cells(zhbstart, 1), mastersheet.Cells(recordendrow, zhb)).Copy()
+                sourcesheet.Range(sourcesheet.Cells(zhbstart, 1), sourcesheet.Cells(recordendrow, zhb)).Copy()
                 ' E.g. target row 100 receiving rows 3..50 needs 100+50-3+1 = 148 below the sheet
                 ' capacity.
                 If (masterrecordcount + recordendrow - zhbstart + 1) < maxrowcount Then
@@ -377,7 +377,7 @@ Partial Public Class main
                 ' Column widths come only from the first file's sheets.
                 If j = 0 Then
                     For inrecordcount = 1 To zhb
-                        tempsheet.Range(tempsheet.Cells(1, inrecordcount), tempsheet.Cells(1, inrecordcount)).ColumnWidth = mastersheet.Range(mastersheet.Cells(1, inrecordcount), mastersheet.Cells(1, inrecordcount)).ColumnWidth
+                        tempsheet.Range(tempsheet.Cells(1, inrecordcount), tempsheet.Cells(1, inrecordcount)).ColumnWidth = sourcesheet.Range(sourcesheet.Cells(1, inrecordcount), sourcesheet.Cells(1, inrecordcount)).ColumnWidth
                     Next inrecordcount
                 End If
 outsheet:
@@ -403,11 +403,11 @@ quitshowsheet:
         ' From here on, errors mean a save failure and jump to handle.
         On Error GoTo handle
         reportsheet.Cells.EntireColumn.AutoFit()
-        ' Worksheet.SaveAs saves the whole containing workbook, templatewb, under the chosen name.
+        ' Worksheet.SaveAs saves the whole containing workbook, mergedwb, under the chosen name.
         tempsheet.SaveAs(mergefilename)
         ' The report is saved as a separate workbook in the same folder.
-        masterwb.SaveAs(dirstr + "合并结果报告", , , , , , Excel.XlSaveAsAccessMode.xlNoChange)
-        masterwb.Application.DisplayAlerts = True
+        reportwb.SaveAs(dirstr + "合并结果报告", , , , , , Excel.XlSaveAsAccessMode.xlNoChange)
+        reportwb.Application.DisplayAlerts = True
         If hbwcopen.Checked = True Then
             ' More than the two created workbooks still open is treated as a failed merge; Excel
             ' quits without showing the result.
@@ -418,7 +418,7 @@ quitshowsheet:
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            templatewb.Application.DisplayAlerts = True
+            mergedwb.Application.DisplayAlerts = True
             Excelapp.Visible = True
             jdlabel.Text = "合并成功完成！"
             kshbbtgroupenable()
@@ -426,13 +426,13 @@ quitshowsheet:
             jdlabel.Text = "合并成功完成！"
             If hbwcshutdown.Checked Then
                 ' Excel is closed before the shutdown helper starts.
-                templatewb.Close()
+                mergedwb.Close()
                 Excelapp.Quit()
                 Shell(Application.StartupPath + "\autoshutdowncomputer.exe", 1)
                 kshbbtgroupenable()
                 Exit Sub
             End If
-            templatewb.Close()
+            mergedwb.Close()
             Excelapp.Quit()
             kshbbtgroupenable()
         End If

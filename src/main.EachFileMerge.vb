@@ -15,11 +15,11 @@ Partial Public Class main
         Dim l As Long
         Dim i As Long, j As Integer
 
-        Dim Workbook1 As Microsoft.Office.Interop.Excel.Workbook
-        Dim workbook2 As Microsoft.Office.Interop.Excel.Workbook
-        Dim xlksk As Microsoft.Office.Interop.Excel.Workbook
-        Dim sh6 As Worksheet
-        Dim Sheet1 As Worksheet, Sheet2 As Worksheet
+        Dim sourcewb As Microsoft.Office.Interop.Excel.Workbook
+        Dim mergedwb As Microsoft.Office.Interop.Excel.Workbook
+        Dim reportwb As Microsoft.Office.Interop.Excel.Workbook
+        Dim mergedsheet As Worksheet
+        Dim sourcesheet As Worksheet, reportsheet As Worksheet
         zcjcbool = False
         Dim wjpath As String
         Dim shti As Integer
@@ -162,11 +162,11 @@ Partial Public Class main
         pathdir = newmypath & LTrim(RTrim(hbfilename.Text))
         ' Report workbook: column 1 holds the file name and column 2 the result, with one row per
         ' file at j + 2.
-        xlksk = exapp.Workbooks.Add
-        Sheet2 = xlksk.Worksheets(1)
-        xlksk.Application.DisplayAlerts = False
-        Sheet2.Cells(1, 1) = "文件名"
-        Sheet2.Cells(1, 2) = "合并结果"
+        reportwb = exapp.Workbooks.Add
+        reportsheet = reportwb.Worksheets(1)
+        reportwb.Application.DisplayAlerts = False
+        reportsheet.Cells(1, 1) = "文件名"
+        reportsheet.Cells(1, 2) = "合并结果"
 
         exapp.DisplayAlerts = False
         exapp.AskToUpdateLinks = False
@@ -179,31 +179,31 @@ Partial Public Class main
             MsgBox("软件未注册只能合并每个Excel文件的前" & Conversion.Str(shcopycol) & "行，要想完整合并数据请注册正式版。", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "Excel合并精灵")
         End If
         On Error Resume Next
-        hbmaxrow = Sheet2.Rows.Count
+        hbmaxrow = reportsheet.Rows.Count
         For j = 0 To filelistbox.Items.Count - 1
-            workbook2 = exapp.Workbooks.Add
-            sh6 = workbook2.Worksheets(1)
+            mergedwb = exapp.Workbooks.Add
+            mergedsheet = mergedwb.Worksheets(1)
             ' File name after the last backslash, shown in the report.
             str = Mid(filelistbox.Items(j), InStrRev(filelistbox.Items(j), "\") + 1, Len(filelistbox.Items(j)) - InStrRev(filelistbox.Items(j), "\"))
-            Sheet2.Cells(j + 2, 1) = str
-            Sheet2.Cells(j + 2, 2) = "失败"
+            reportsheet.Cells(j + 2, 1) = str
+            reportsheet.Cells(j + 2, 2) = "失败"
             str = filelistbox.Items(j)
             filelistbox.SelectedIndex = j
             hdhbsheetrow = 1
             If yespassradio.Checked = False Then
                 With exapp
-                    Workbook1 = .Workbooks.Open(str)
+                    sourcewb = .Workbooks.Open(str)
                 End With
             Else
                 With exapp
                     ' Positional arguments open the file read-only with the password from
                     ' passwordtext.
-                    Workbook1 = .Workbooks.Open(str, , 1, , Me.passwordtext.Text)
+                    sourcewb = .Workbooks.Open(str, , 1, , Me.passwordtext.Text)
                 End With
             End If
             exapp.Visible = False
             shti = 0
-            hbxh = Workbook1.Sheets.Count '得到要合并工作表的个数
+            hbxh = sourcewb.Sheets.Count '得到要合并工作表的个数
             shtj = 0
             begincopybool = True
             If stophbbz = True Then
@@ -216,24 +216,24 @@ Partial Public Class main
                 shti = shti + 1
                 startrow = startrowstr(shti - 1)
                 ufdtjl = ufdtjl + 1
-                If shti > Workbook1.Sheets.Count Then
+                If shti > sourcewb.Sheets.Count Then
                     GoTo lsask
                 End If
-                Sheet1 = Workbook1.Sheets(shti)
-                Sheet1.AutoFilterMode = False
+                sourcesheet = sourcewb.Sheets(shti)
+                sourcesheet.AutoFilterMode = False
 
                 ' Each selection mode sends unselected sheets to lsaskssj, which only counts the
                 ' sheet off.
                 If jshb.Checked = True Then
                     If shti Mod 2 <> 0 Then
-                        Sheet1 = Workbook1.Sheets(shti)
+                        sourcesheet = sourcewb.Sheets(shti)
                     Else
                         GoTo lsaskssj
                     End If
                 End If
                 If oshb.Checked = True Then
                     If shti Mod 2 = 0 Then
-                        Sheet1 = Workbook1.Sheets(shti)
+                        sourcesheet = sourcewb.Sheets(shti)
                     Else
                         GoTo lsaskssj
                     End If
@@ -242,23 +242,23 @@ Partial Public Class main
                 If zdhb1.Checked = True Then
 
                     If InStr(1, zdhbtextstr, "@" & RTrim(LTrim(Str(shti))) & "@") > 0 Then
-                        Sheet1 = Workbook1.Sheets(shti)
+                        sourcesheet = sourcewb.Sheets(shti)
                     Else
                         GoTo lsaskssj
                     End If
                 End If
 
                 If zdhb2.Checked = True Then
-                    If InStr(1, zdhbtextstr, "@" & Sheet1.Name & "@") > 0 Then
-                        Sheet1 = Workbook1.Sheets(shti)
+                    If InStr(1, zdhbtextstr, "@" & sourcesheet.Name & "@") > 0 Then
+                        sourcesheet = sourcewb.Sheets(shti)
                     Else
                         GoTo lsaskssj
                     End If
                 End If
                 If allhb.Checked = True Then
-                    Sheet1 = Workbook1.Sheets(shti)
+                    sourcesheet = sourcewb.Sheets(shti)
                 End If
-                sh6 = workbook2.Worksheets(1)
+                mergedsheet = mergedwb.Worksheets(1)
                 If stophbbz = True Then
                     GoTo hbEND
                 End If
@@ -267,14 +267,14 @@ Partial Public Class main
                 hbhssheetrowcount = 0
                 sheetcol = 0
                 ' A search for "*" that finds nothing means the sheet is empty.
-                copyrge = Sheet1.Cells.Find(What:="*", SearchDirection:=XlSearchDirection.xlNext)
+                copyrge = sourcesheet.Cells.Find(What:="*", SearchDirection:=XlSearchDirection.xlNext)
                 If IsNothing(copyrge) Then
                     GoTo lsaskssj
                 End If
-                shtcolcount = Sheet1.UsedRange.Rows.Count
+                shtcolcount = sourcesheet.UsedRange.Rows.Count
                 ' Searching backwards from the start wraps round to the last non-empty cell, so
                 ' its Row is the last used row.
-                shtcolcount = Sheet1.UsedRange.Find(What:="*", SearchDirection:=XlSearchDirection.xlPrevious).Row
+                shtcolcount = sourcesheet.UsedRange.Find(What:="*", SearchDirection:=XlSearchDirection.xlPrevious).Row
                 sheetcol = shtcolcount
 
                 ' A sheet whose last used row is above its start row has nothing to copy.
@@ -305,7 +305,7 @@ Partial Public Class main
                         sheetcol = (shcopycol - 1 + startrow)
                     End If
                 End If
-                Sheet1.Range(Sheet1.Cells(strcopybegin, 1), Sheet1.Cells(sheetcol, uacol)).Copy()
+                sourcesheet.Range(sourcesheet.Cells(strcopybegin, 1), sourcesheet.Cells(sheetcol, uacol)).Copy()
                 ' Rows needed = sheetcol - strcopybegin + 1; e.g. next free row 10 and source rows
                 ' 2..6 end at row 14. Reaching the capacity stops the whole merge.
                 If hdhbsheetrow + sheetcol - strcopybegin + 1 >= hbmaxrow Then
@@ -314,41 +314,41 @@ Partial Public Class main
                     GoTo hbEND
                 Else
                     If hbnrradio.Checked = True Then
-                        sh6.Paste(sh6.Range(sh6.Cells(hdhbsheetrow, 1), sh6.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)))
+                        mergedsheet.Paste(mergedsheet.Range(mergedsheet.Cells(hdhbsheetrow, 1), mergedsheet.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)))
 
                     End If
 
 
                     If hbgsradio.Checked = True Then
-                        sh6.Range(sh6.Cells(hdhbsheetrow, 1), sh6.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteValues)
-                        sh6.Range(sh6.Cells(hdhbsheetrow, 1), sh6.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteFormulas)
+                        mergedsheet.Range(mergedsheet.Cells(hdhbsheetrow, 1), mergedsheet.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteValues)
+                        mergedsheet.Range(mergedsheet.Cells(hdhbsheetrow, 1), mergedsheet.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteFormulas)
                     End If
                     If hbszradio.Checked = True Then
-                        sh6.Range(sh6.Cells(hdhbsheetrow, 1), sh6.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteValues)
-                        sh6.Range(sh6.Cells(hdhbsheetrow, 1), sh6.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteFormats)
+                        mergedsheet.Range(mergedsheet.Cells(hdhbsheetrow, 1), mergedsheet.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteValues)
+                        mergedsheet.Range(mergedsheet.Cells(hdhbsheetrow, 1), mergedsheet.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteFormats)
                     End If
 
                     If hbgssradio.Checked = True Then
-                        sh6.Range(sh6.Cells(hdhbsheetrow, 1), sh6.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteValues)
+                        mergedsheet.Range(mergedsheet.Cells(hdhbsheetrow, 1), mergedsheet.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteValues)
                     End If
 
                     If hbbkradio.Checked = True Then
-                        sh6.Range(sh6.Cells(hdhbsheetrow, 1), sh6.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteAllExceptBorders)
+                        mergedsheet.Range(mergedsheet.Cells(hdhbsheetrow, 1), mergedsheet.Cells(hdhbsheetrow + sheetcol - strcopybegin, uacol)).PasteSpecial(XlPasteType.xlPasteAllExceptBorders)
                     End If
 
                 End If
                 hdhbsheetrow = hdhbsheetrow + sheetcol - strcopybegin + 1
-                If Err.Number = 0 Then Sheet2.Cells(j + 2, 2) = "成功"
+                If Err.Number = 0 Then reportsheet.Cells(j + 2, 2) = "成功"
 
                 ' hdhbsheetrow already points past the pasted block, so this always steps back at
                 ' least once; it keeps moving up while the key column is blank, never below
                 ' startrow.
                 If Combo2.SelectedIndex >= 0 Then
-                    hbsavestr = Convert.ToString(sh6.Cells(hdhbsheetrow, Combo2.SelectedIndex + 1).Value)
+                    hbsavestr = Convert.ToString(mergedsheet.Cells(hdhbsheetrow, Combo2.SelectedIndex + 1).Value)
                     Do While hbsavestr = "" And hdhbsheetrow > startrow
                         Me.jdlabel.Text = "正在去掉空行:" + Str(hdhbsheetrow)
                         hdhbsheetrow = hdhbsheetrow - 1
-                        hbsavestr = Convert.ToString(sh6.Cells(hdhbsheetrow, Combo2.SelectedIndex + 1).Value)
+                        hbsavestr = Convert.ToString(mergedsheet.Cells(hdhbsheetrow, Combo2.SelectedIndex + 1).Value)
                     Loop
 
                 End If
@@ -361,7 +361,7 @@ Partial Public Class main
                 If begincopybool = True Then
                     begincopybool = False
                     For sheetxh = 1 To uacol
-                        sh6.Range(sh6.Cells(1, sheetxh), sh6.Cells(1, sheetxh)).ColumnWidth = Sheet1.Range(Sheet1.Cells(1, sheetxh), Sheet1.Cells(1, sheetxh)).ColumnWidth
+                        mergedsheet.Range(mergedsheet.Cells(1, sheetxh), mergedsheet.Cells(1, sheetxh)).ColumnWidth = sourcesheet.Range(sourcesheet.Cells(1, sheetxh), sourcesheet.Cells(1, sheetxh)).ColumnWidth
                     Next
                 End If
 lsaskssj:
@@ -371,39 +371,39 @@ lsaskssj:
             ' Drops the extension, so the output is named from the source file's base name.
             str = Mid(str, 1, InStrRev(str, ".") - 1)
             wjpath = newmypath & "合并" & str
-            workbook2.SaveAs(wjpath)
+            mergedwb.SaveAs(wjpath)
 
-            workbook2.Close()
+            mergedwb.Close()
 lsask:
             ' Clears the copy selection left by Copy before the source is closed.
-            Workbook1.Application.CutCopyMode = False
+            sourcewb.Application.CutCopyMode = False
 
-            Workbook1.Close()
+            sourcewb.Close()
         Next
 
 hbEND:
         ' When the merge stops early, the source workbook still open is closed here.
         If stophbbz = True Then
-            Workbook1.Application.CutCopyMode = False
+            sourcewb.Application.CutCopyMode = False
 
-            Workbook1.Close()
+            sourcewb.Close()
         End If
 
         If fzcjcbj = True Then
-            Workbook1.Application.CutCopyMode = False
+            sourcewb.Application.CutCopyMode = False
 
-            Workbook1.Close()
+            sourcewb.Close()
         End If
         On Error GoTo hberr
-        Sheet2.Cells.EntireColumn.AutoFit()
+        reportsheet.Cells.EntireColumn.AutoFit()
 
 
 
         ' The report is saved under a fixed name in the output folder.
-        xlksk.SaveAs(newmypath & "合并结果报告")
+        reportwb.SaveAs(newmypath & "合并结果报告")
 
-        xlksk.Application.DisplayAlerts = True
-        xlksk.Close()
+        reportwb.Application.DisplayAlerts = True
+        reportwb.Close()
         jdlabel.Text = "合并成功完成！"
         If hbwcshutdown.Checked = True Then
             exapp.Quit()
@@ -439,7 +439,7 @@ DYMSG:
         exerrmsg = exerrmsg & "     1、请把你合并的文件发给软件作者分析具体原因。     " & vbCrLf & vbCrLf
         exerrmsg = exerrmsg & "     2、你也可以重新设置再试试。     "
         MsgBox(exerrmsg, MsgBoxStyle.Critical, "Excel合并精灵")
-        workbook2.Close()
+        mergedwb.Close()
         exapp.Quit()
         kshbbtgroupenable()
 

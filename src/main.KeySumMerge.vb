@@ -94,7 +94,7 @@ Partial Public Class main
 
         Dim xNum As Long  'Excel 行数
         Dim excelFileName As String
-        Dim excelColNum As Long
+        Dim keystartrow As Long
         Dim excelRowNum As Long
         Dim i As Long
         Dim k As Integer
@@ -117,7 +117,6 @@ Partial Public Class main
         Dim yfind As Long
         Dim firstaddr As String '第一个Find对象
         Dim nextaddr As String '被匹配的范围
-        Dim ptext As String
         Dim startrow As Long
         Dim lastrow As Long
         Dim perfilename As String
@@ -253,9 +252,9 @@ Partial Public Class main
         End If
 
         sheetcount = 1
-        ' Despite its name, this is the first data row for key matching. Non-numeric text fails
-        ' the conversion and goes to ErrHandler2.
-        excelColNum = LTrim(RTrim(hbstartrow.Text))
+        ' The first data row for key matching. Non-numeric text fails the conversion and goes to
+        ' ErrHandler2.
+        keystartrow = LTrim(RTrim(hbstartrow.Text))
         ' SelectedIndex is 0-based and Excel columns are 1-based; an unselected combo gives column
         ' 0.
         zjh = Combo1.SelectedIndex + 1  '获取主字段列的索引号 
@@ -345,9 +344,7 @@ Partial Public Class main
                 End If
 
 
-                ptext = "正在合并文件:" + filelistbox.Items(k)
-
-                jdlabel.Text = ptext
+                jdlabel.Text = "正在合并文件:" + filelistbox.Items(k)
 
                 startrow = 0
                 yfind = 0
@@ -390,7 +387,7 @@ Partial Public Class main
 
                 Else
 
-                    excelRowNum = excelColNum
+                    excelRowNum = keystartrow
 
                     ' Reading stops at the first row whose key cell is blank, so rows below a gap
                     ' in the key column are not merged.
@@ -418,7 +415,7 @@ Partial Public Class main
 
                         ' This matches the whole cell in the key column from the start row down to
                         ' the last used row.
-                        wcrow = MysheetN.Range(MysheetN.Cells(excelColNum, zjh), MysheetN.Cells(finds, zjh)).Find(splistzhu, , , XlLookAt.xlWhole, , XlSearchDirection.xlPrevious).Row
+                        wcrow = MysheetN.Range(MysheetN.Cells(keystartrow, zjh), MysheetN.Cells(finds, zjh)).Find(splistzhu, , , XlLookAt.xlWhole, , XlSearchDirection.xlPrevious).Row
 
                         If wcrow <> 0 Then
                             si = wcrow

@@ -13,14 +13,14 @@ Partial Public Class main
 
         Dim fa, tmp, szk, fan1, qsz As String
         Dim i As Long
-        Dim norepeat, szsrag As Boolean
+        Dim schemeexists, szsrag As Boolean
         fa = Trim(szcom.Text)
         If fa = "" Then
             MsgBox("请输入方案名称!", MsgBoxStyle.Critical, "Excel合并精灵")
             szcom.Focus()
             Exit Sub
         End If
-        norepeat = False
+        schemeexists = False
         ' szk.z must already exist, or ReadAllText throws. It is read and written with the system
         ' ANSI code page, here and in the delete handler, so names keep the same bytes both ways.
         szk = System.IO.File.ReadAllText(Application.StartupPath + "\szk.z", System.Text.Encoding.Default)
@@ -30,7 +30,7 @@ Partial Public Class main
         szk = szk & vbCrLf & fa
         fan1 = Application.StartupPath + "\" + fa + ".ini"
         If IO.File.Exists(fan1) = True Then
-            norepeat = True
+            schemeexists = True
             If MsgBox(fa + "方案已经存在,是否覆盖?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "bellanix") = MsgBoxResult.No Then Exit Sub
         End If
 
@@ -194,7 +194,7 @@ Partial Public Class main
         'hbwcactionop  是否打开完成后的文件 1:打开  2:不打开
 
 
-        If norepeat = False Then
+        If schemeexists = False Then
             szcom.Items.Add(fa)
             System.IO.File.WriteAllText(Application.StartupPath + "\szk.z", szk, System.Text.Encoding.Default)
         Else
@@ -388,7 +388,7 @@ Partial Public Class main
     Public Sub Button3_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
 
         Dim sz, sz1, fan1 As String
-        Dim norepeat As Boolean
+        Dim schemeexists As Boolean
 
         sz = Trim(szcom.Text)
         If sz = "" Then
@@ -403,7 +403,7 @@ Partial Public Class main
         End If
 
         If MsgBox("确实要删除 " & sz & " 方案吗?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Excel合并精灵") = MsgBoxResult.No Then Exit Sub
-        norepeat = False
+        schemeexists = False
         sz1 = sz
         sz = sz & vbCrLf
         Dim szk2 As String
@@ -413,15 +413,15 @@ Partial Public Class main
         ' the last entry, which has no trailing CRLF.
         If InStr(vbCrLf & szk, vbCrLf & sz) > 0 Then
             szk2 = Mid(Replace(vbCrLf & szk, vbCrLf & sz, vbCrLf), 3)
-            norepeat = True
+            schemeexists = True
         Else
             If InStr(szk & vbCrLf, vbCrLf + sz1 + vbCrLf) > 0 Then
                 szk2 = Replace(szk & vbCrLf, vbCrLf + sz1 + vbCrLf, "")
-                norepeat = True
+                schemeexists = True
             End If
         End If
 
-        If norepeat = True Then
+        If schemeexists = True Then
             ' File.Delete does not throw when the file is missing, which is the case when this
             ' runs from the load handler.
             System.IO.File.Delete(Application.StartupPath + "\" + sz1 + ".ini")
