@@ -67,34 +67,34 @@ namespace ExcelMerge {
 			hangNamespace.hang.CloseProcess("excel");
 			hangNamespace.hang.CloseProcess("et");
 			if (this.isRegister && Directory.Exists(this.tb_Folder.Text.Trim())) {
-				bool flag = false;
-				string text = "";
+				bool anyXlsx = false;
+				string mergedPath = "";
 				try {
-					Microsoft.Office.Interop.Excel._Application excel_ = new Microsoft.Office.Interop.Excel.ApplicationClass();
-					Microsoft.Office.Interop.Excel._Workbook workbook = excel_.Workbooks.Add(true);
-					Microsoft.Office.Interop.Excel._Worksheet worksheet = (Microsoft.Office.Interop.Excel._Worksheet)workbook.Sheets[1];
-					worksheet.Name = DateTime.Now.ToString("yyyyMMddHHmmss");
-					Microsoft.Office.Interop.Excel._Worksheet anotherSheet = null;
+					Microsoft.Office.Interop.Excel._Application excel = new Microsoft.Office.Interop.Excel.ApplicationClass();
+					Microsoft.Office.Interop.Excel._Workbook mergedWorkbook = excel.Workbooks.Add(true);
+					Microsoft.Office.Interop.Excel._Worksheet firstSheet = (Microsoft.Office.Interop.Excel._Worksheet)mergedWorkbook.Sheets[1];
+					firstSheet.Name = DateTime.Now.ToString("yyyyMMddHHmmss");
+					Microsoft.Office.Interop.Excel._Worksheet lastSheet = null;
 					List<string> fileNameInFolder = hangNamespace.hang.GetFileName(this.tb_Folder.Text, ".xls", ".xlsx", "FullName");
 					for (int i = 0; i < fileNameInFolder.Count; i++) {
 						this.lb_State_1.ForeColor = Color.Red;
 						this.lb_State_1.Text = "(" + (i + 1).ToString() + ")" + fileNameInFolder[i] + " 合并中...";
 						Application.DoEvents();
 						if (Regex.IsMatch(fileNameInFolder[i], ".xlsx$", RegexOptions.IgnoreCase)) {
-							flag = true;
+							anyXlsx = true;
 						}
 						try {
 							// A file that fails to open or copy is only logged, so the rest of the
 							// folder is still merged.
-							Microsoft.Office.Interop.Excel._Workbook workbook2 = excel_.Workbooks.Open(fileNameInFolder[i], this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing);
-							for (int j = 1; j < workbook2.Sheets.Count + 1; j++) {
+							Microsoft.Office.Interop.Excel._Workbook sourceWorkbook = excel.Workbooks.Open(fileNameInFolder[i], this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing);
+							for (int j = 1; j < sourceWorkbook.Sheets.Count + 1; j++) {
 								// Each copied sheet goes after the current last sheet of the
 								// target, so the sheets keep their file and sheet order.
-								anotherSheet = (Microsoft.Office.Interop.Excel._Worksheet)workbook.Sheets[workbook.Sheets.Count];
-								Microsoft.Office.Interop.Excel._Worksheet worksheet2 = (Microsoft.Office.Interop.Excel._Worksheet)workbook2.Sheets[j];
-								worksheet2.Copy(System.Reflection.Missing.Value, anotherSheet);
+								lastSheet = (Microsoft.Office.Interop.Excel._Worksheet)mergedWorkbook.Sheets[mergedWorkbook.Sheets.Count];
+								Microsoft.Office.Interop.Excel._Worksheet sourceSheet = (Microsoft.Office.Interop.Excel._Worksheet)sourceWorkbook.Sheets[j];
+								sourceSheet.Copy(System.Reflection.Missing.Value, lastSheet);
 							}
-							workbook2.Close(false, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
+							sourceWorkbook.Close(false, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
 						} catch {
 							this.g_errorLogArr.Add(fileNameInFolder[i]);
 						}
@@ -102,37 +102,37 @@ namespace ExcelMerge {
 					// The first sheet only serves as an anchor for Copy; it is deleted once all
 					// sheets are copied. If no sheet was copied it is the only sheet, and the
 					// deletion fails into the outer catch.
-					worksheet.Delete();
-					excel_.AlertBeforeOverwriting = false;
-					if (flag) {
-						text = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
+					firstSheet.Delete();
+					excel.AlertBeforeOverwriting = false;
+					if (anyXlsx) {
+						mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
 						// 51 and 56 are the Excel file format codes for .xlsx and for the 97-2003
 						// .xls format.
-						workbook.SaveAs(text, 51, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+						mergedWorkbook.SaveAs(mergedPath, 51, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 					} else {
-						text = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
-						workbook.SaveAs(text, 56, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+						mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
+						mergedWorkbook.SaveAs(mergedPath, 56, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 					}
-					workbook.Close(false, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
+					mergedWorkbook.Close(false, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
 					hangNamespace.hang.CloseProcess("excel");
-					MessageBox.Show("成功合并到：" + text);
+					MessageBox.Show("成功合并到：" + mergedPath);
 				} catch {
 					hangNamespace.hang.CloseProcess("excel");
 					MessageBox.Show("当前环境不支持此合并方式，请尝试使用兼容合并！");
 				}
 				// The error list file is rewritten when files failed and removed when none did. A
 				// list from an older run therefore never remains beside a clean result.
-				string text2 = Path.Combine(Application.StartupPath, "出错文件目录.txt");
+				string errorListPath = Path.Combine(Application.StartupPath, "出错文件目录.txt");
 				if (this.g_errorLogArr.Count > 0) {
-					string text3 = "";
+					string errorList = "";
 					for (int k = 0; k < this.g_errorLogArr.Count; k++) {
-						text3 = text3 + this.g_errorLogArr[k] + "\r\n";
+						errorList = errorList + this.g_errorLogArr[k] + "\r\n";
 					}
 					// The list is cleared so failures do not carry over into the next run.
 					this.g_errorLogArr.Clear();
-					hangNamespace.hang.WriteTxt(text2, text3);
-				} else if (File.Exists(text2)) {
-					File.Delete(text2);
+					hangNamespace.hang.WriteTxt(errorListPath, errorList);
+				} else if (File.Exists(errorListPath)) {
+					File.Delete(errorListPath);
 				}
 				this.lb_State_1.ForeColor = Color.Black;
 				this.lb_State_1.Text = "-";
@@ -319,38 +319,38 @@ namespace ExcelMerge {
 			hangNamespace.hang.CloseProcess("excel");
 			hangNamespace.hang.CloseProcess("et");
 			try {
-				bool flag = false;
-				string text = "";
-				string text2 = this.tb_ExcelFile.Text.Trim();
-				if (Regex.IsMatch(text2, "\\.xlsx$", RegexOptions.IgnoreCase)) {
-					flag = true;
+				bool isXlsx = false;
+				string mergedPath = "";
+				string sourcePath = this.tb_ExcelFile.Text.Trim();
+				if (Regex.IsMatch(sourcePath, "\\.xlsx$", RegexOptions.IgnoreCase)) {
+					isXlsx = true;
 				}
-				if (this.isRegister && File.Exists(text2)) {
-					Microsoft.Office.Interop.Excel._Application excel_ = new Microsoft.Office.Interop.Excel.ApplicationClass();
-					Microsoft.Office.Interop.Excel._Workbook workbook = excel_.Workbooks.Open(text2, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing);
+				if (this.isRegister && File.Exists(sourcePath)) {
+					Microsoft.Office.Interop.Excel._Application excel = new Microsoft.Office.Interop.Excel.ApplicationClass();
+					Microsoft.Office.Interop.Excel._Workbook workbook = excel.Workbooks.Open(sourcePath, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing);
 					int count = workbook.Sheets.Count;
-					Microsoft.Office.Interop.Excel._Worksheet worksheet = (Microsoft.Office.Interop.Excel._Worksheet)excel_.Worksheets[count];
+					Microsoft.Office.Interop.Excel._Worksheet lastSheet = (Microsoft.Office.Interop.Excel._Worksheet)excel.Worksheets[count];
 					// The summary sheet is added after the last original sheet. This keeps indices
 					// 1..count pointing at the originals while the loop below reads them.
-					Microsoft.Office.Interop.Excel._Worksheet worksheet2 = (Microsoft.Office.Interop.Excel._Worksheet)excel_.Worksheets.Add(System.Reflection.Missing.Value, worksheet, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
-					worksheet2.Name = "汇总Sheet" + DateTime.Now.ToString("(yyyyMMddHHmmss)");
-					int num = 1;
-					int num2 = 1;
+					Microsoft.Office.Interop.Excel._Worksheet mergedSheet = (Microsoft.Office.Interop.Excel._Worksheet)excel.Worksheets.Add(System.Reflection.Missing.Value, lastSheet, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
+					mergedSheet.Name = "汇总Sheet" + DateTime.Now.ToString("(yyyyMMddHHmmss)");
+					int nextRow = 1;
+					int nextColumn = 1;
 					Microsoft.Office.Interop.Excel.Range range = null;
 					for (int i = 1; i < count + 1; i++) {
-						Microsoft.Office.Interop.Excel._Worksheet worksheet3 = (Microsoft.Office.Interop.Excel._Worksheet)excel_.Worksheets[i];
+						Microsoft.Office.Interop.Excel._Worksheet sheet = (Microsoft.Office.Interop.Excel._Worksheet)excel.Worksheets[i];
 						this.lb_State_1.ForeColor = Color.Red;
-						this.lb_State_1.Text = worksheet3.Name + " 合并中...";
+						this.lb_State_1.Text = sheet.Name + " 合并中...";
 						Application.DoEvents();
-						worksheet3.UsedRange.Copy(Type.Missing);
+						sheet.UsedRange.Copy(Type.Missing);
 						if (this.rbtn_RowsMerge.Checked) {
-							range = worksheet2.get_Range(worksheet2.Cells[num, 1], worksheet2.Cells[num, 1]);
+							range = mergedSheet.get_Range(mergedSheet.Cells[nextRow, 1], mergedSheet.Cells[nextRow, 1]);
 						} else {
-							range = worksheet2.get_Range(worksheet2.Cells[1, num2], worksheet2.Cells[1, num2]);
+							range = mergedSheet.get_Range(mergedSheet.Cells[1, nextColumn], mergedSheet.Cells[1, nextColumn]);
 						}
 						// Alerts are turned off so PasteSpecial does not stop for a confirmation
 						// dialog.
-						excel_.DisplayAlerts = false;
+						excel.DisplayAlerts = false;
 						unchecked {
 							range.get_Range("A1", Type.Missing).PasteSpecial(Microsoft.Office.Interop.Excel.XlPasteType.xlPasteAll, Microsoft.Office.Interop.Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone, Type.Missing, Type.Missing);
 						}
@@ -358,25 +358,25 @@ namespace ExcelMerge {
 						// first paste of 10 rows at row 1, the used range has 10 rows, so the next
 						// sheet goes to row 11. Columns advance the same way for side-by-side
 						// merging.
-						num = worksheet2.UsedRange.Cells.Rows.Count + 1;
-						num2 = worksheet2.UsedRange.Cells.Columns.Count + 1;
+						nextRow = mergedSheet.UsedRange.Cells.Rows.Count + 1;
+						nextColumn = mergedSheet.UsedRange.Cells.Columns.Count + 1;
 					}
 					// The originals are always deleted at index 1 because each deletion shifts the
 					// rest down. After count deletions, only the summary sheet remains.
 					for (int i = 1; i < count + 1; i++) {
-						((Microsoft.Office.Interop.Excel._Worksheet)excel_.Worksheets[1]).Delete();
+						((Microsoft.Office.Interop.Excel._Worksheet)excel.Worksheets[1]).Delete();
 					}
-					excel_.AlertBeforeOverwriting = false;
-					if (flag) {
-						text = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
-						workbook.SaveAs(text, 51, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+					excel.AlertBeforeOverwriting = false;
+					if (isXlsx) {
+						mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
+						workbook.SaveAs(mergedPath, 51, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 					} else {
-						text = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
-						workbook.SaveAs(text, 56, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+						mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
+						workbook.SaveAs(mergedPath, 56, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 					}
 					workbook.Close(false, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
 					hangNamespace.hang.CloseProcess("excel");
-					MessageBox.Show("成功合并到：" + text);
+					MessageBox.Show("成功合并到：" + mergedPath);
 				}
 			} catch {
 				hangNamespace.hang.CloseProcess("excel");
@@ -515,35 +515,35 @@ namespace ExcelMerge {
 				if (this.isRegister && File.Exists(this.tb_ExcelFileSplit.Text.Trim())) {
 					// The split folder is emptied first, so it holds only the files from this run.
 					hangNamespace.hang.DeleteFolderFile(Path.Combine(Application.StartupPath, "拆分"));
-					Microsoft.Office.Interop.Excel._Application excel_ = new Microsoft.Office.Interop.Excel.ApplicationClass();
-					Microsoft.Office.Interop.Excel._Workbook workbook = excel_.Workbooks.Open(this.tb_ExcelFileSplit.Text, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing);
-					Microsoft.Office.Interop.Excel._Workbook workbook2 = null;
-					Microsoft.Office.Interop.Excel._Worksheet worksheet = null;
-					Microsoft.Office.Interop.Excel._Worksheet worksheet2 = null;
-					string text = "";
+					Microsoft.Office.Interop.Excel._Application excel = new Microsoft.Office.Interop.Excel.ApplicationClass();
+					Microsoft.Office.Interop.Excel._Workbook workbook = excel.Workbooks.Open(this.tb_ExcelFileSplit.Text, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing, this.missing);
+					Microsoft.Office.Interop.Excel._Workbook splitWorkbook = null;
+					Microsoft.Office.Interop.Excel._Worksheet firstSheet = null;
+					Microsoft.Office.Interop.Excel._Worksheet sheet = null;
+					string splitPath = "";
 					for (int i = 1; i < workbook.Sheets.Count + 1; i++) {
 						// Each sheet gets a new workbook whose default first sheet is an anchor
 						// for Copy and is deleted afterwards.
-						workbook2 = excel_.Workbooks.Add(true);
-						worksheet = (Microsoft.Office.Interop.Excel._Worksheet)workbook2.Sheets[1];
-						worksheet.Name = DateTime.Now.ToString("yyyyMMddHHmmss");
-						worksheet2 = (Microsoft.Office.Interop.Excel._Worksheet)workbook.Sheets[i];
-						worksheet2.Copy(System.Reflection.Missing.Value, worksheet);
-						worksheet.Delete();
+						splitWorkbook = excel.Workbooks.Add(true);
+						firstSheet = (Microsoft.Office.Interop.Excel._Worksheet)splitWorkbook.Sheets[1];
+						firstSheet.Name = DateTime.Now.ToString("yyyyMMddHHmmss");
+						sheet = (Microsoft.Office.Interop.Excel._Worksheet)workbook.Sheets[i];
+						sheet.Copy(System.Reflection.Missing.Value, firstSheet);
+						firstSheet.Delete();
 						// This match is case-sensitive, unlike the other extension checks. Any
 						// name ending in "xlsx" is saved with the default format, and all others
 						// as .xls.
 						if (Regex.IsMatch(this.tb_ExcelFileSplit.Text, "xlsx$")) {
-							text = Path.Combine(Application.StartupPath, "拆分\\" + worksheet2.Name + ".xlsx");
-							workbook2.SaveAs(text, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+							splitPath = Path.Combine(Application.StartupPath, "拆分\\" + sheet.Name + ".xlsx");
+							splitWorkbook.SaveAs(splitPath, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 						} else {
-							text = Path.Combine(Application.StartupPath, "拆分\\" + worksheet2.Name + ".xls");
-							workbook2.SaveAs(text, 56, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+							splitPath = Path.Combine(Application.StartupPath, "拆分\\" + sheet.Name + ".xls");
+							splitWorkbook.SaveAs(splitPath, 56, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 						}
-						workbook2.Close(false, this.missing, this.missing);
+						splitWorkbook.Close(false, this.missing, this.missing);
 					}
 					MessageBox.Show("成功拆分到" + Path.Combine(Application.StartupPath, "拆分"));
-					excel_.AlertBeforeOverwriting = false;
+					excel.AlertBeforeOverwriting = false;
 					workbook.Close(false, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
 					hangNamespace.hang.CloseProcess("excel");
 				}
