@@ -147,32 +147,32 @@ namespace ExcelMerge {
 			hangNamespace.hang.CloseProcess("excel");
 			hangNamespace.hang.CloseProcess("et");
 			if (this.isRegister && Directory.Exists(this.tb_Folder.Text.Trim())) {
-				bool flag = false;
-				string text = "";
+				bool anyXlsx = false;
+				string mergedPath = "";
 				try {
 					List<string> fileNameInFolder = hangNamespace.hang.GetFileName(this.tb_Folder.Text, ".xls", ".xlsx", "FullName");
 					int count = fileNameInFolder.Count;
 					for (int i = 0; i < count; i++) {
 						if (Regex.IsMatch(fileNameInFolder[i], "\\.xlsx$", RegexOptions.IgnoreCase)) {
-							flag = true;
+							anyXlsx = true;
 						}
 					}
 					NPOI.SS.UserModel.IWorkbook workbook = null;
 					NPOI.SS.UserModel.ISheet sheet = null;
-					NPOI.SS.UserModel.IRow iRow = null;
-					NPOI.SS.UserModel.ICell iCell = null;
-					NPOI.SS.UserModel.IWorkbook workbook2 = null;
-					NPOI.SS.UserModel.ISheet sheet2 = null;
-					NPOI.SS.UserModel.IRow iRow2 = null;
+					NPOI.SS.UserModel.IRow row = null;
 					NPOI.SS.UserModel.ICell cell = null;
+					NPOI.SS.UserModel.IWorkbook mergedWorkbook = null;
+					NPOI.SS.UserModel.ISheet mergedSheet = null;
+					NPOI.SS.UserModel.IRow mergedRow = null;
+					NPOI.SS.UserModel.ICell mergedCell = null;
 					string sheetName = "";
 					Dictionary<string, NPOI.SS.UserModel.ICellStyle> dateStyles = new Dictionary<string, NPOI.SS.UserModel.ICellStyle>();
 					// The output format is fixed before any file is read. A single .xlsx file in
 					// the folder makes the combined workbook .xlsx.
-					if (flag) {
-						workbook2 = new NPOI.XSSF.UserModel.XSSFWorkbook();
+					if (anyXlsx) {
+						mergedWorkbook = new NPOI.XSSF.UserModel.XSSFWorkbook();
 					} else {
-						workbook2 = new NPOI.HSSF.UserModel.HSSFWorkbook();
+						mergedWorkbook = new NPOI.HSSF.UserModel.HSSFWorkbook();
 					}
 					for (int i = 0; i < count; i++) {
 						this.lb_State_1.ForeColor = Color.Red;
@@ -186,8 +186,8 @@ namespace ExcelMerge {
 									workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 								}
 							} else {
-								using (FileStream fileStream2 = File.Open(fileNameInFolder[i], FileMode.Open, FileAccess.Read)) {
-									workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream2);
+								using (FileStream fileStream = File.Open(fileNameInFolder[i], FileMode.Open, FileAccess.Read)) {
+									workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream);
 								}
 							}
 							int numberOfSheets = workbook.NumberOfSheets;
@@ -199,7 +199,7 @@ namespace ExcelMerge {
 								// example, "Data" becomes "Data(2)", then "Data(3)".
 								while (true) {
 									try {
-										sheet2 = workbook2.CreateSheet(sheetName);
+										mergedSheet = mergedWorkbook.CreateSheet(sheetName);
 										break;
 									} catch {
 										// An existing trailing "(n)" is incremented rather than
@@ -223,50 +223,50 @@ namespace ExcelMerge {
 								// target sheet was already created above, so the last sheet of the
 								// output is removed again when empty sheets are to be skipped.
 								if (this.cb_FileMergeNPOI.Checked && lastRowNum == 0 && sheet.GetRow(0) == null) {
-									workbook2.RemoveSheetAt(workbook2.NumberOfSheets - 1);
+									mergedWorkbook.RemoveSheetAt(mergedWorkbook.NumberOfSheets - 1);
 								} else {
 									// Missing source rows are created so every row index from 0 to
 									// LastRowNum is copied. Row positions stay the same as in the
 									// source.
 									for (int k = 0; k < sheet.LastRowNum + 1; k++) {
 										if (sheet.GetRow(k) == null) {
-											iRow = sheet.CreateRow(k);
+											row = sheet.CreateRow(k);
 										} else {
-											iRow = sheet.GetRow(k);
+											row = sheet.GetRow(k);
 										}
-										iRow2 = sheet2.CreateRow(k);
-										int lastCellNum = iRow.LastCellNum;
+										mergedRow = mergedSheet.CreateRow(k);
+										int lastCellNum = row.LastCellNum;
 										for (int l = 0; l < lastCellNum; l++) {
-											if (iRow.GetCell(l) == null) {
-												iCell = iRow.CreateCell(l);
+											if (row.GetCell(l) == null) {
+												cell = row.CreateCell(l);
 											} else {
-												iCell = iRow.GetCell(l);
+												cell = row.GetCell(l);
 											}
-											NPOI.SS.UserModel.CellType cellType = iCell.CellType;
-											cell = iRow2.CreateCell(l);
+											NPOI.SS.UserModel.CellType cellType = cell.CellType;
+											mergedCell = mergedRow.CreateCell(l);
 											// The type is set first. The String, Formula and Error
 											// branches then create the cell again at the same
 											// index and write their value into that new cell.
-											cell.SetCellType(cellType);
+											mergedCell.SetCellType(cellType);
 											if (cellType == NPOI.SS.UserModel.CellType.Numeric) {
 												// Numeric cells with a date format are copied as
 												// DateTime with that format so they keep their date
 												// meaning.
-												if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(iCell)) {
-													cell.SetCellValue(iCell.DateCellValue);
-													cell.CellStyle = DateStyle(workbook2, dateStyles, iCell.CellStyle.GetDataFormatString());
+												if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(cell)) {
+													mergedCell.SetCellValue(cell.DateCellValue);
+													mergedCell.CellStyle = DateStyle(mergedWorkbook, dateStyles, cell.CellStyle.GetDataFormatString());
 												} else {
-													cell.SetCellValue(iCell.NumericCellValue);
+													mergedCell.SetCellValue(cell.NumericCellValue);
 												}
 											} else if (cellType == NPOI.SS.UserModel.CellType.String) {
-												iRow2.CreateCell(l).SetCellValue(iCell.StringCellValue);
+												mergedRow.CreateCell(l).SetCellValue(cell.StringCellValue);
 											} else if (cellType == NPOI.SS.UserModel.CellType.Formula) {
-												iRow2.CreateCell(l).SetCellFormula(iCell.CellFormula);
+												mergedRow.CreateCell(l).SetCellFormula(cell.CellFormula);
 											} else if (cellType != NPOI.SS.UserModel.CellType.Blank) {
 												if (cellType == NPOI.SS.UserModel.CellType.Error) {
-													iRow2.CreateCell(l).SetCellErrorValue(iCell.ErrorCellValue);
+													mergedRow.CreateCell(l).SetCellErrorValue(cell.ErrorCellValue);
 												} else if (cellType == NPOI.SS.UserModel.CellType.Boolean) {
-													cell.SetCellValue(iCell.BooleanCellValue);
+													mergedCell.SetCellValue(cell.BooleanCellValue);
 												}
 											}
 										}
@@ -277,28 +277,28 @@ namespace ExcelMerge {
 							this.g_errorLogArr.Add(fileNameInFolder[i]);
 						}
 					}
-					if (flag) {
-						text = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
+					if (anyXlsx) {
+						mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
 					} else {
-						text = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
+						mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
 					}
-					using (FileStream fileStream3 = new FileStream(text, FileMode.Create)) {
-						workbook2.Write(fileStream3);
+					using (FileStream fileStream = new FileStream(mergedPath, FileMode.Create)) {
+						mergedWorkbook.Write(fileStream);
 					}
-					MessageBox.Show("成功合并到：" + text);
+					MessageBox.Show("成功合并到：" + mergedPath);
 				} catch {
 					MessageBox.Show("兼容模式合并失败，请尝试用一般合并！");
 				}
-				string text2 = Path.Combine(Application.StartupPath, "出错文件目录.txt");
+				string errorListPath = Path.Combine(Application.StartupPath, "出错文件目录.txt");
 				if (this.g_errorLogArr.Count > 0) {
-					string text3 = "";
+					string errorList = "";
 					for (int k = 0; k < this.g_errorLogArr.Count; k++) {
-						text3 = text3 + this.g_errorLogArr[k] + "\r\n";
+						errorList = errorList + this.g_errorLogArr[k] + "\r\n";
 					}
 					this.g_errorLogArr.Clear();
-					hangNamespace.hang.WriteTxt(text2, text3);
-				} else if (File.Exists(text2)) {
-					File.Delete(text2);
+					hangNamespace.hang.WriteTxt(errorListPath, errorList);
+				} else if (File.Exists(errorListPath)) {
+					File.Delete(errorListPath);
 				}
 				this.lb_State_1.ForeColor = Color.Black;
 				this.lb_State_1.Text = "-";
@@ -400,40 +400,40 @@ namespace ExcelMerge {
 					// The box holds a 1-based column number and NPOI cells are 0-based, so 1 means
 					// column index 0. Values below 1 are clamped to 0. An empty box makes
 					// int.Parse throw, which ends in the failure message below.
-					int num = int.Parse(this.tb_sheetMergeNPOI.Text) - 1;
-					if (num < 0) {
-						num = 0;
+					int keyColumn = int.Parse(this.tb_sheetMergeNPOI.Text) - 1;
+					if (keyColumn < 0) {
+						keyColumn = 0;
 					}
-					string text = this.tb_ExcelFile.Text.Trim();
-					if (this.isRegister && File.Exists(text)) {
+					string sourcePath = this.tb_ExcelFile.Text.Trim();
+					if (this.isRegister && File.Exists(sourcePath)) {
 						// The .xls name is the default and is replaced below for .xlsx input. For
 						// any other extension no workbook is opened, and the later use of the null
 						// workbook falls into the catch.
-						string text2 = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
+						string mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xls");
 						NPOI.SS.UserModel.IWorkbook workbook = null;
 						NPOI.SS.UserModel.ISheet sheet = null;
-						NPOI.SS.UserModel.IRow iRow = null;
-						NPOI.SS.UserModel.ICell iCell = null;
-						NPOI.SS.UserModel.IWorkbook workbook2 = null;
-						NPOI.SS.UserModel.ISheet sheet2 = null;
-						NPOI.SS.UserModel.IRow iRow2 = null;
+						NPOI.SS.UserModel.IRow row = null;
 						NPOI.SS.UserModel.ICell cell = null;
-						NPOI.SS.UserModel.ICell cell2 = null;
+						NPOI.SS.UserModel.IWorkbook mergedWorkbook = null;
+						NPOI.SS.UserModel.ISheet mergedSheet = null;
+						NPOI.SS.UserModel.IRow mergedRow = null;
+						NPOI.SS.UserModel.ICell mergedCell = null;
+						NPOI.SS.UserModel.ICell keyCell = null;
 						Dictionary<string, NPOI.SS.UserModel.ICellStyle> dateStyles = new Dictionary<string, NPOI.SS.UserModel.ICellStyle>();
-						if (Regex.IsMatch(text, "\\.xlsx$", RegexOptions.IgnoreCase)) {
-							workbook2 = new NPOI.XSSF.UserModel.XSSFWorkbook();
-							using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read)) {
+						if (Regex.IsMatch(sourcePath, "\\.xlsx$", RegexOptions.IgnoreCase)) {
+							mergedWorkbook = new NPOI.XSSF.UserModel.XSSFWorkbook();
+							using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
 								workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 							}
-							text2 = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
-						} else if (Regex.IsMatch(text, "\\.xls$", RegexOptions.IgnoreCase)) {
-							workbook2 = new NPOI.HSSF.UserModel.HSSFWorkbook();
-							using (FileStream fileStream2 = File.Open(text, FileMode.Open, FileAccess.Read)) {
-								workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream2);
+							mergedPath = Path.Combine(Application.StartupPath, "汇总" + DateTime.Now.ToString("(yyyyMMddHHmmss)") + ".xlsx");
+						} else if (Regex.IsMatch(sourcePath, "\\.xls$", RegexOptions.IgnoreCase)) {
+							mergedWorkbook = new NPOI.HSSF.UserModel.HSSFWorkbook();
+							using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
+								workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream);
 							}
 						}
 						string sheetName = "汇总Sheet";
-						sheet2 = workbook2.CreateSheet(sheetName);
+						mergedSheet = mergedWorkbook.CreateSheet(sheetName);
 						for (int i = 0; i < workbook.NumberOfSheets; i++) {
 							sheet = workbook.GetSheetAt(i);
 							this.lb_State_1.ForeColor = Color.Red;
@@ -442,57 +442,57 @@ namespace ExcelMerge {
 							for (int j = 0; j < sheet.LastRowNum + 1; j++) {
 								// The current physical row count of the summary sheet is the next
 								// free row index, so rows from all sheets stack with no gaps.
-								int physicalNumberOfRows = sheet2.PhysicalNumberOfRows;
+								int physicalNumberOfRows = mergedSheet.PhysicalNumberOfRows;
 								if (sheet.GetRow(j) == null) {
-									iRow = sheet.CreateRow(j);
+									row = sheet.CreateRow(j);
 								} else {
-									iRow = sheet.GetRow(j);
+									row = sheet.GetRow(j);
 								}
-								iRow2 = sheet2.CreateRow(physicalNumberOfRows);
-								cell2 = iRow.GetCell(num);
+								mergedRow = mergedSheet.CreateRow(physicalNumberOfRows);
+								keyCell = row.GetCell(keyColumn);
 								if (this.cb_sheetMergeNPOI.Checked) {
 									// When skipping is on, a row is dropped if the chosen column
 									// is missing, blank or an empty string. The row just created
 									// in the summary is removed so it does not leave a gap.
-									if (cell2 == null || cell2.CellType == NPOI.SS.UserModel.CellType.Blank || (cell2.CellType == NPOI.SS.UserModel.CellType.String && cell2.StringCellValue == "")) {
-										sheet2.RemoveRow(iRow2);
+									if (keyCell == null || keyCell.CellType == NPOI.SS.UserModel.CellType.Blank || (keyCell.CellType == NPOI.SS.UserModel.CellType.String && keyCell.StringCellValue == "")) {
+										mergedSheet.RemoveRow(mergedRow);
 										continue;
 									}
 								}
-								for (int k = 0; k < iRow.LastCellNum; k++) {
-									if (iRow.GetCell(k) == null) {
-										iCell = iRow.CreateCell(k);
+								for (int k = 0; k < row.LastCellNum; k++) {
+									if (row.GetCell(k) == null) {
+										cell = row.CreateCell(k);
 									} else {
-										iCell = iRow.GetCell(k);
+										cell = row.GetCell(k);
 									}
-									NPOI.SS.UserModel.CellType cellType = iCell.CellType;
-									cell = iRow2.CreateCell(k);
-									cell.SetCellType(cellType);
+									NPOI.SS.UserModel.CellType cellType = cell.CellType;
+									mergedCell = mergedRow.CreateCell(k);
+									mergedCell.SetCellType(cellType);
 									if (cellType == NPOI.SS.UserModel.CellType.Numeric) {
-										if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(iCell)) {
-											cell.SetCellValue(iCell.DateCellValue);
-											cell.CellStyle = DateStyle(workbook2, dateStyles, iCell.CellStyle.GetDataFormatString());
+										if (NPOI.SS.UserModel.DateUtil.IsCellDateFormatted(cell)) {
+											mergedCell.SetCellValue(cell.DateCellValue);
+											mergedCell.CellStyle = DateStyle(mergedWorkbook, dateStyles, cell.CellStyle.GetDataFormatString());
 										} else {
-											cell.SetCellValue(iCell.NumericCellValue);
+											mergedCell.SetCellValue(cell.NumericCellValue);
 										}
 									} else if (cellType == NPOI.SS.UserModel.CellType.String) {
-										iRow2.CreateCell(k).SetCellValue(iCell.StringCellValue);
+										mergedRow.CreateCell(k).SetCellValue(cell.StringCellValue);
 									} else if (cellType == NPOI.SS.UserModel.CellType.Formula) {
-										iRow2.CreateCell(k).SetCellFormula(iCell.CellFormula);
+										mergedRow.CreateCell(k).SetCellFormula(cell.CellFormula);
 									} else if (cellType != NPOI.SS.UserModel.CellType.Blank) {
 										if (cellType == NPOI.SS.UserModel.CellType.Error) {
-											iRow2.CreateCell(k).SetCellErrorValue(iCell.ErrorCellValue);
+											mergedRow.CreateCell(k).SetCellErrorValue(cell.ErrorCellValue);
 										} else if (cellType == NPOI.SS.UserModel.CellType.Boolean) {
-											cell.SetCellValue(iCell.BooleanCellValue);
+											mergedCell.SetCellValue(cell.BooleanCellValue);
 										}
 									}
 								}
 							}
 						}
-						using (FileStream fileStream3 = File.Open(text2, FileMode.OpenOrCreate, FileAccess.ReadWrite)) {
-							workbook2.Write(fileStream3);
+						using (FileStream fileStream = File.Open(mergedPath, FileMode.OpenOrCreate, FileAccess.ReadWrite)) {
+							mergedWorkbook.Write(fileStream);
 						}
-						MessageBox.Show("成功合并到：" + text2);
+						MessageBox.Show("成功合并到：" + mergedPath);
 					}
 				} catch {
 					MessageBox.Show("兼容模式合并失败，请尝试用一般合并！");
@@ -561,62 +561,62 @@ namespace ExcelMerge {
 			hangNamespace.hang.CloseProcess("excel");
 			hangNamespace.hang.CloseProcess("et");
 			try {
-				string text = this.tb_ExcelFileSplit.Text.Trim();
-				if (this.isRegister && File.Exists(text)) {
+				string sourcePath = this.tb_ExcelFileSplit.Text.Trim();
+				if (this.isRegister && File.Exists(sourcePath)) {
 					hangNamespace.hang.DeleteFolderFile(Path.Combine(Application.StartupPath, "拆分"));
-					bool flag = false;
-					string text2 = "";
+					bool isXlsx = false;
+					string splitPath = "";
 					NPOI.SS.UserModel.IWorkbook workbook = null;
-					if (Regex.IsMatch(text, "\\.xlsx$", RegexOptions.IgnoreCase)) {
-						flag = true;
+					if (Regex.IsMatch(sourcePath, "\\.xlsx$", RegexOptions.IgnoreCase)) {
+						isXlsx = true;
 						new NPOI.XSSF.UserModel.XSSFWorkbook();
-						using (FileStream fileStream = File.Open(text, FileMode.Open, FileAccess.Read)) {
+						using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
 							workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 						}
-					} else if (Regex.IsMatch(text, "\\.xls$", RegexOptions.IgnoreCase)) {
+					} else if (Regex.IsMatch(sourcePath, "\\.xls$", RegexOptions.IgnoreCase)) {
 						new NPOI.HSSF.UserModel.HSSFWorkbook();
-						using (FileStream fileStream2 = File.Open(text, FileMode.Open, FileAccess.Read)) {
-							workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream2);
+						using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
+							workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream);
 						}
 					}
 					int numberOfSheets = workbook.NumberOfSheets;
 					for (int i = 0; i < numberOfSheets; i++) {
-						if (flag) {
+						if (isXlsx) {
 							// The workbook is read from disk again on every pass because the
 							// removals below change the loaded copy. Each output must start from
 							// the full set of sheets.
-							using (FileStream fileStream3 = File.Open(text, FileMode.Open, FileAccess.Read)) {
-								workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream3);
+							using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
+								workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 							}
 						} else {
-							using (FileStream fileStream4 = File.Open(text, FileMode.Open, FileAccess.Read)) {
-								workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream4);
+							using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
+								workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream);
 							}
 						}
-						// A byte is enough here because b only ever holds 0 or 1.
-						byte b = 0;
+						// A byte is enough here because removeIndex only ever holds 0 or 1.
+						byte removeIndex = 0;
 						for (int j = 0; j < numberOfSheets; j++) {
 							if (i == j) {
-								b = 1;
+								removeIndex = 1;
 							} else {
-								// b is 0 until the kept sheet is passed and 1 after it, so
-								// removing at index b always drops the next unwanted sheet and
-								// leaves the kept one at index 0. With sheets A, B, C and i = 1: j
-								// = 0 removes A at index 0, j = 1 sets b = 1, and j = 2 removes C
-								// at index 1, leaving only B.
-								workbook.RemoveSheetAt((int)b);
+								// removeIndex is 0 until the kept sheet is passed and 1 after
+								// it, so removing at that index always drops the next unwanted
+								// sheet and leaves the kept one at index 0. With sheets A, B, C
+								// and i = 1: j = 0 removes A at index 0, j = 1 sets removeIndex
+								// = 1, and j = 2 removes C at index 1, leaving only B.
+								workbook.RemoveSheetAt((int)removeIndex);
 							}
 						}
-						if (flag) {
+						if (isXlsx) {
 							// The output file is named after the only remaining sheet. A sheet
 							// name that repeats in another run overwrites that file in the split
 							// folder.
-							text2 = Path.Combine(Application.StartupPath, "拆分\\" + workbook.GetSheetName(0) + ".xlsx");
+							splitPath = Path.Combine(Application.StartupPath, "拆分\\" + workbook.GetSheetName(0) + ".xlsx");
 						} else {
-							text2 = Path.Combine(Application.StartupPath, "拆分\\" + workbook.GetSheetName(0) + ".xls");
+							splitPath = Path.Combine(Application.StartupPath, "拆分\\" + workbook.GetSheetName(0) + ".xls");
 						}
-						using (FileStream fileStream5 = File.Open(text2, FileMode.OpenOrCreate, FileAccess.ReadWrite)) {
-							workbook.Write(fileStream5);
+						using (FileStream fileStream = File.Open(splitPath, FileMode.OpenOrCreate, FileAccess.ReadWrite)) {
+							workbook.Write(fileStream);
 						}
 					}
 					MessageBox.Show("成功拆分到" + Path.Combine(Application.StartupPath, "拆分"));
