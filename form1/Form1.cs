@@ -218,11 +218,10 @@ namespace ExcelMerge {
 										}
 									}
 								}
-								int lastRowNum = sheet.LastRowNum;
 								// A sheet with LastRowNum 0 and no row 0 has no rows at all. Its
 								// target sheet was already created above, so the last sheet of the
 								// output is removed again when empty sheets are to be skipped.
-								if (this.cb_FileMergeNPOI.Checked && lastRowNum == 0 && sheet.GetRow(0) == null) {
+								if (this.cb_FileMergeNPOI.Checked && sheet.LastRowNum == 0 && sheet.GetRow(0) == null) {
 									mergedWorkbook.RemoveSheetAt(mergedWorkbook.NumberOfSheets - 1);
 								} else {
 									// Missing source rows are created so every row index from 0 to
@@ -307,8 +306,7 @@ namespace ExcelMerge {
 
 		private void btn_ExcelSelect_Click(object sender, EventArgs e) {
 			this.tb_ExcelFile.Text = "";
-			string text = hangNamespace.hang.OpenFileDialog("Excel files(*.xls,*.xlsx,*.xlsm)|*.xls;*.xlsx;*.xlsm");
-			this.tb_ExcelFile.Text = text;
+			this.tb_ExcelFile.Text = hangNamespace.hang.OpenFileDialog("Excel files(*.xls,*.xlsx,*.xlsm)|*.xls;*.xlsx;*.xlsm");
 		}
 
 		/// <summary>
@@ -351,9 +349,7 @@ namespace ExcelMerge {
 						// Alerts are turned off so PasteSpecial does not stop for a confirmation
 						// dialog.
 						excel.DisplayAlerts = false;
-						unchecked {
-							range.get_Range("A1", Type.Missing).PasteSpecial(Microsoft.Office.Interop.Excel.XlPasteType.xlPasteAll, Microsoft.Office.Interop.Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone, Type.Missing, Type.Missing);
-						}
+						range.get_Range("A1", Type.Missing).PasteSpecial(Microsoft.Office.Interop.Excel.XlPasteType.xlPasteAll, Microsoft.Office.Interop.Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone, Type.Missing, Type.Missing);
 						// The next paste starts one row below the summary's used range. After a
 						// first paste of 10 rows at row 1, the used range has 10 rows, so the next
 						// sheet goes to row 11. Columns advance the same way for side-by-side
@@ -504,8 +500,7 @@ namespace ExcelMerge {
 
 		private void btn_ExcelSelectSplit_Click(object sender, EventArgs e) {
 			this.tb_ExcelFileSplit.Text = "";
-			string text = hangNamespace.hang.OpenFileDialog("Excel files(*.xls,*.xlsx,*.xlsm)|*.xls;*.xlsx;*.xlsm");
-			this.tb_ExcelFileSplit.Text = text;
+			this.tb_ExcelFileSplit.Text = hangNamespace.hang.OpenFileDialog("Excel files(*.xls,*.xlsx,*.xlsm)|*.xls;*.xlsx;*.xlsm");
 		}
 
 		private void btn_sheetSplit_Click(object sender, EventArgs e) {
@@ -569,12 +564,10 @@ namespace ExcelMerge {
 					NPOI.SS.UserModel.IWorkbook workbook = null;
 					if (Regex.IsMatch(sourcePath, "\\.xlsx$", RegexOptions.IgnoreCase)) {
 						isXlsx = true;
-						new NPOI.XSSF.UserModel.XSSFWorkbook();
 						using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
 							workbook = new NPOI.XSSF.UserModel.XSSFWorkbook(fileStream);
 						}
 					} else if (Regex.IsMatch(sourcePath, "\\.xls$", RegexOptions.IgnoreCase)) {
-						new NPOI.HSSF.UserModel.HSSFWorkbook();
 						using (FileStream fileStream = File.Open(sourcePath, FileMode.Open, FileAccess.Read)) {
 							workbook = new NPOI.HSSF.UserModel.HSSFWorkbook(fileStream);
 						}
@@ -604,7 +597,7 @@ namespace ExcelMerge {
 								// sheet and leaves the kept one at index 0. With sheets A, B, C
 								// and i = 1: j = 0 removes A at index 0, j = 1 sets removeIndex
 								// = 1, and j = 2 removes C at index 1, leaving only B.
-								workbook.RemoveSheetAt((int)removeIndex);
+								workbook.RemoveSheetAt(removeIndex);
 							}
 						}
 						if (isXlsx) {
